@@ -32,7 +32,7 @@ Partial Public Class TopForm
             Exit Sub
         ElseIf nitem1 = DataSheetNameCombo.Text Then
             ' The sheet holding the response data cannot also serve as the fixed-profile sheet.
-            MsgBox(fixirpcmt(0))
+            MsgBox(fixformcmt(0))
             FixCombo_SOM.SelectedIndex = 0
             Exit Sub
         Else

@@ -14,7 +14,7 @@ Partial Public Class TopForm
                 Exit Sub
 
             Case DataSheetNameCombo.Text
-                MsgBox(fixformcmt(3))
+                MsgBox(fixformcmt(0))
                 ' Setting SelectedIndex in code does not raise SelectionChangeCommitted, so this
                 ' reset does not re-enter the handler.
                 FixCombo_ATS.SelectedIndex = 0
@@ -108,7 +108,7 @@ Partial Public Class TopForm
         End With
 
         With FixIRPForm
-            .Text = fixformcmt(1)
+            .Text = fixformcmt(3)
             .FormBorderStyle = FormBorderStyle.Sizable
             With .FixIRPGridView
                 .ColumnCount = 0
