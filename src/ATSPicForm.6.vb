@@ -10,7 +10,7 @@ Imports System.Drawing.Drawing2D
 Partial Public Class ATSPicForm
     Inherits System.Windows.Forms.Form
 
-	Private Sub ToRightButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+	Private Sub ToRightButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapToRightButton.Click
 
 		' Map type 2 leaves both the picture and the stored coordinates unchanged.
 		Select Case maptype

@@ -166,6 +166,8 @@ Public Class ItemSelectionForm
             ' finds its top row, and scanning the last row finds its left column; -1 means there
             ' is no block.
             For j = 1 To vrow
+                ' The label row of this sheet, not the one an earlier Set read.
+                If .Item(0, j).Style.BackColor = labelIDcolor Then bluerow = j
                 With .Item(vcol, j)
                     If .Style.BackColor = datacolor Then
                         skyrow = .RowIndex

@@ -1,0 +1,39 @@
+Public Class MapTests
+
+    Private Shared Function Pixels(box As PictureBox) As Byte()
+        Using ms As New IO.MemoryStream()
+            box.Image.Save(ms, Imaging.ImageFormat.Bmp)
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub RightButtonTurnsTheRadialMapAndLeavesThe2DMap()
+        Run(Sub()
+                Dim coords = {{"Q1", 0.3, 0.1, 0.4}, {"Q2", -0.5, 0.2, 0.6}, {"Q3", 0.2, -0.7, 0.3}, {"Q4", 0.6, 0.5, -0.2}}
+                With Global.dalratec.My.MyProject.Forms.ATScoordForm.ATScoordGridView
+                    .ColumnCount = 4
+                    .RowCount = 5
+                    For i = 0 To 3
+                        For j = 0 To 3
+                            .Item(j, i + 1).Value = coords(i, j)
+                        Next
+                    Next
+                End With
+                Dim map = Global.dalratec.My.MyProject.Forms.ATSPicForm
+                map.Show()
+                Press(map.MapClearButton)
+                Dim drawn = Pixels(map.MapPicBox)
+                Press(map.MapToRightButton)
+                Assert.NotEqual(drawn, Pixels(map.MapPicBox))
+
+                map.MapTypeCombo.SelectedIndex = 2
+                Press(map.MapClearButton)
+                drawn = Pixels(map.MapPicBox)
+                Press(map.MapToRightButton)
+                Assert.Equal(drawn, Pixels(map.MapPicBox))
+                map.Hide()
+            End Sub)
+    End Sub
+
+End Class
