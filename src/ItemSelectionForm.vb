@@ -8,11 +8,11 @@ Public Class ItemSelectionForm
     Private frmset As String = "Set"
     Private frmcheck As String = "Check all items"
     Private frmuncheck As String = "Uncheck all items"
-    Private missindex As String = "hanako example"
+    Friend missindex As String = "hanako example"
     ''' <summary>
     ''' scoring is always 0 or 1 and is also the column offset of the category columns.
     ''' </summary>
-    Private scoring As Integer = 0
+    Friend scoring As Integer = 0
     Private nparamdefaultindex As Integer = 1
     Private targetdfltGTM As Integer = 0
     Private targetdfltSOM As Integer = 1
@@ -22,9 +22,9 @@ Public Class ItemSelectionForm
     Private vrow As Integer
     Private acol As Integer
     Private arow As Integer
-    Private skycol As Integer
-    Private skyrow As Integer
-    Private bluecol As Integer
+    Friend skycol As Integer
+    Friend skyrow As Integer
+    Friend bluecol As Integer
     Private bluerow As Integer
     Private orarow As Integer
 

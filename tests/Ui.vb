@@ -144,6 +144,14 @@ Public Module Ui
         Next
     End Sub
 
+    ''' <summary>The sheet row of the title of the table with this title, 0 when there is none.</summary>
+    Public Function TableRow(ws As IXLWorksheet, title As String) As Integer
+        For r = 1 To ws.LastRowUsed().RowNumber()
+            If ws.Cell(r, 1).GetString() = title Then Return r
+        Next
+        Return 0
+    End Function
+
     Private Sub SetCell(c As IXLCell, v As Object)
         If v Is Nothing Then Return
         If TypeOf v Is String Then c.Value = CStr(v) Else c.Value = CDbl(v)
