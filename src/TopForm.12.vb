@@ -22,6 +22,7 @@ Partial Public Class TopForm
 #Region "出力"
     Dim outsheets As List(Of KeyValuePair(Of String, List(Of Object())))
     Dim outpaint As List(Of Object())       'sheet, row, column, color
+    Dim outcharts As List(Of Object())      'sheet, header row, rows, columns, title, y title
 #End Region
 
     ''' <summary>
@@ -142,6 +143,7 @@ Partial Public Class TopForm
     Private Sub BeginOutput()
         outsheets = New List(Of KeyValuePair(Of String, List(Of Object())))
         outpaint = New List(Of Object())
+        outcharts = New List(Of Object())
     End Sub
 
     Private Function OutSheet(ByVal sheet As String) As List(Of Object())
@@ -180,6 +182,11 @@ Partial Public Class TopForm
             Case Is <= 0.2 : If Not correlation Then c = Ycoloring1
         End Select
         If c >= 0 Then outpaint.Add(New Object() {sheet, row, col, c})
+    End Sub
+
+    ''' <summary>A line chart over ranks (or abilities) of the table just added: its header row and the rows below it.</summary>
+    Private Sub AddChart(ByVal sheet As String, ByVal rows As Integer, ByVal cols As Integer, ByVal title As String, ByVal xtitle As String, ByVal ytitle As String)
+        outcharts.Add(New Object() {sheet, OutSheet(sheet).Count - rows, rows, cols, title, xtitle, ytitle})
     End Sub
 
     Private Function ItemHeader(ByVal ParamArray labels() As Object) As Object()
@@ -260,6 +267,18 @@ Partial Public Class TopForm
             ws.Range(ws.Cells(1, 1), ws.Cells(s.Value.Count, ncol)).Value = cells
             For Each p In outpaint.Where(Function(q) q(0) = s.Key)
                 ws.Cells(p(1), p(2)).Interior.Color = p(3)
+            Next
+            For Each g In outcharts.Where(Function(q) q(0) = s.Key)
+                With ws.ChartObjects().Add(40 * (g(3) + 1), 15 * (g(1) - 1), 360, 216).Chart
+                    .ChartType = Excel.XlChartType.xlLineMarkers
+                    .SetSourceData(ws.Range(ws.Cells(g(1), 1), ws.Cells(g(1) + g(2), g(3))))
+                    .HasTitle = True
+                    .ChartTitle.Text = g(4)
+                    .Axes(Excel.XlAxisType.xlCategory).HasTitle = True
+                    .Axes(Excel.XlAxisType.xlCategory).AxisTitle.Text = g(5)
+                    .Axes(Excel.XlAxisType.xlValue).HasTitle = True
+                    .Axes(Excel.XlAxisType.xlValue).AxisTitle.Text = g(6)
+                End With
             Next
         Next
         xlBook.Save()

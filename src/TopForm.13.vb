@@ -147,4 +147,116 @@ Partial Public Class TopForm
         Return Pearson(idx.Select(Function(i) x(i)).ToArray(), ys) * Math.Sqrt(VarianceOf(ys) * (ys.Length - 1) / ys.Length) / s
     End Function
 
+    '○適合度（ベンチマークモデル：総得点群ごとのカテゴリ比率，ヌルモデル：項目ごとのカテゴリ比率）
+
+    ''' <summary>
+    ''' Item fit rows (Ifitlabel order) and, last, the test fit row. predict(i, j, k) is the model's
+    ''' probability of category k of item j for examinee i; nparam(j) the model's parameters of item j.
+    ''' </summary>
+    Private Function FitIndices(ByVal predict As Func(Of Integer, Integer, Integer, Double), ByVal nparam As Func(Of Integer, Double)) As Double()()
+        Dim groups = Enumerable.Range(0, nexam).GroupBy(Function(i) tscore(i)).Select(Function(g) g.ToArray()).ToArray()
+        Dim rows(nitem)() As Double
+        Dim sum(3) As Double
+        For j = 0 To nitem - 1
+            Dim llb As Double = 0, llm As Double = 0, lln As Double = 0, pb As Double = 0
+            Dim all(ncat(j) - 1) As Double
+            For Each g In groups
+                Dim obs = g.Where(Function(i) resp(i, j) >= 0).ToArray()
+                If obs.Length = 0 Then Continue For
+                pb += ncat(j) - 1
+                For k = 0 To ncat(j) - 1
+                    Dim n As Integer = obs.Count(Function(i) resp(i, j) = k)
+                    all(k) += n
+                    If n > 0 Then
+                        llb += n * Math.Log(n / obs.Length)
+                        llm += n * Math.Log(Math.Max(obs.Average(Function(i) predict(i, j, k)), 1.0E-300))
+                    End If
+                Next
+            Next
+            For k = 0 To ncat(j) - 1
+                If all(k) > 0 Then lln += all(k) * Math.Log(all(k) / all.Sum())
+            Next
+            Dim fit() As Double = {2 * (llb - llm), pb - nparam(j), 2 * (llb - lln), pb - (ncat(j) - 1)}
+            rows(j) = Indices(fit)
+            For m = 0 To 3
+                sum(m) += fit(m)
+            Next
+        Next
+        rows(nitem) = Indices(sum)
+        Return rows
+    End Function
+
+    ''' <summary>{chi-square, df, P, NFI, RFI, IFI, TLI, CFI, RMSEA, AIC, CAIC, BIC} from the model's and the null model's chi-squares and dfs.</summary>
+    Private Function Indices(ByVal fit() As Double) As Double()
+        Dim cm As Double = fit(0), dm As Double = fit(1), cn As Double = fit(2), dn As Double = fit(3)
+        Return {cm, dm, ChisqUpper(cm, dm),
+                1 - cm / cn,
+                1 - (cm / dm) / (cn / dn),
+                (cn - cm) / (cn - dm),
+                (cn / dn - cm / dm) / (cn / dn - 1),
+                1 - Math.Max(cm - dm, 0) / Math.Max(Math.Max(cn - dn, cm - dm), 0),
+                Math.Sqrt(Math.Max(cm - dm, 0) / (dm * (nexam - 1))),
+                cm - 2 * dm,
+                cm - dm * (Math.Log(nexam) + 1),
+                cm - dm * Math.Log(nexam)}
+    End Function
+
+    Private Shared Function LogGamma(ByVal x As Double) As Double
+        Dim c() As Double = {76.180091729471457, -86.505320329416776, 24.014098240830911, -1.231739572450155, 0.001208650973866179, -0.000005395239384953}
+        Dim t As Double = x + 5.5
+        Dim s As Double = 1.000000000190015
+        For k = 0 To 5
+            s += c(k) / (x + k + 1)
+        Next
+        Return (x + 0.5) * Math.Log(t) - t + Math.Log(2.5066282746310007 * s / x)
+    End Function
+
+    ''' <summary>Upper tail probability of the chi-square distribution: the regularized gamma Q(df/2, x/2).</summary>
+    Private Shared Function ChisqUpper(ByVal x As Double, ByVal df As Double) As Double
+        If df <= 0 OrElse Double.IsNaN(x) Then Return Double.NaN
+        If x <= 0 Then Return 1
+        Dim a As Double = df / 2, z As Double = x / 2
+        Dim lg As Double = a * Math.Log(z) - z - LogGamma(a)
+        If z < a + 1 Then
+            Dim term As Double = 1 / a, total As Double = term
+            For n = 1 To 1000
+                term *= z / (a + n)
+                total += term
+                If term < total * 0.000000000000001 Then Exit For
+            Next
+            Return 1 - total * Math.Exp(lg)
+        End If
+        Dim b As Double = z + 1 - a, c As Double = 1.0E+300, d As Double = 1 / b, h As Double = d
+        For n = 1 To 1000
+            Dim an As Double = -n * (n - a)
+            b += 2
+            d = an * d + b : If Math.Abs(d) < 1.0E-300 Then d = 1.0E-300
+            c = b + an / c : If Math.Abs(c) < 1.0E-300 Then c = 1.0E-300
+            d = 1 / d
+            h *= d * c
+            If Math.Abs(d * c - 1) < 0.000000000000001 Then Exit For
+        Next
+        Return Math.Exp(lg) * h
+    End Function
+
+    ''' <summary>Weighted pool-adjacent-violators: the nondecreasing sequence nearest to y.</summary>
+    Private Shared Function Monotone(ByVal y() As Double, ByVal w() As Double) As Double()
+        Dim vals As New List(Of Double), wts As New List(Of Double), lens As New List(Of Integer)
+        For q = 0 To y.Length - 1
+            vals.Add(y(q)) : wts.Add(Math.Max(w(q), 1.0E-12)) : lens.Add(1)
+            Do While vals.Count > 1 AndAlso vals(vals.Count - 2) > vals(vals.Count - 1)
+                Dim n As Integer = vals.Count - 1
+                Dim ws As Double = wts(n - 1) + wts(n)
+                vals(n - 1) = (vals(n - 1) * wts(n - 1) + vals(n) * wts(n)) / ws
+                wts(n - 1) = ws : lens(n - 1) += lens(n)
+                vals.RemoveAt(n) : wts.RemoveAt(n) : lens.RemoveAt(n)
+            Loop
+        Next
+        Dim r As New List(Of Double)
+        For b = 0 To vals.Count - 1
+            r.AddRange(Enumerable.Repeat(vals(b), lens(b)))
+        Next
+        Return r.ToArray()
+    End Function
+
 End Class

@@ -94,8 +94,18 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
     End Class
 
+    Public Enum XlChartType
+        xlLineMarkers = 65
+    End Enum
+
+    Public Enum XlAxisType
+        xlCategory = 1
+        xlValue = 2
+    End Enum
+
     Public Class Worksheet
         Friend ReadOnly Sheet As IXLWorksheet
+        Private ReadOnly charts As New ChartObjects
 
         Friend Sub New(ws As IXLWorksheet)
             Sheet = ws
@@ -109,6 +119,11 @@ Namespace Microsoft.Office.Interop.Excel
                 Sheet.Name = value
             End Set
         End Property
+
+        ' Charts are kept on this object only: Excel's drawing is not rebuilt.
+        Public Function ChartObjects() As ChartObjects
+            Return charts
+        End Function
 
         Public ReadOnly Property Cells(RowIndex As Object, ColumnIndex As Object) As Range
             Get
@@ -225,6 +240,47 @@ Namespace Microsoft.Office.Interop.Excel
                 Next
             Next
         End Function
+    End Class
+
+    Public Class ChartObjects
+        Inherits List(Of ChartObject)
+
+        Public Overloads Function Add(Left As Double, Top As Double, Width As Double, Height As Double) As ChartObject
+            Dim c As New ChartObject
+            MyBase.Add(c)
+            Return c
+        End Function
+    End Class
+
+    Public Class ChartObject
+        Public ReadOnly Property Chart As New Chart
+    End Class
+
+    ' Holds what the program sets; nothing is drawn.
+    Public Class Chart
+        Private ReadOnly axisList As New Dictionary(Of XlAxisType, Axis)
+        Public Property ChartType As XlChartType
+        Public Property HasTitle As Boolean
+        Public ReadOnly Property ChartTitle As New ChartTitle
+        Public Property Source As Range
+
+        Public Sub SetSourceData(Source As Range)
+            Me.Source = Source
+        End Sub
+
+        Public Function Axes(Type As XlAxisType) As Axis
+            If Not axisList.ContainsKey(Type) Then axisList(Type) = New Axis
+            Return axisList(Type)
+        End Function
+    End Class
+
+    Public Class Axis
+        Public Property HasTitle As Boolean
+        Public ReadOnly Property AxisTitle As New ChartTitle
+    End Class
+
+    Public Class ChartTitle
+        Public Property Text As String
     End Class
 
     Public Class Interior
