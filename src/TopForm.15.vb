@@ -355,7 +355,8 @@ Partial Public Class TopForm
     ''' <summary>
     ''' Self-organizing map learning: somepoch epochs over the examinees in a fixed-seed random
     ''' order; every rank's profile moves toward the answer by alpha_t times the neighbourhood of
-    ''' the winner rank, alpha_t and sigma_t falling linearly.
+    ''' the winner rank, alpha_t and sigma_t falling linearly. The ranks stand evenly on [0, 1], so
+    ''' sigma_t is a share of the rank scale.
     ''' </summary>
     Private Sub SomEstimate(ByVal mono As Boolean, ByVal prior As Boolean)
         Dim rnd As New Random(1)
@@ -372,7 +373,7 @@ Partial Public Class TopForm
             For Each i In order
                 Dim winner As Integer = Enumerable.Range(0, nrank).OrderByDescending(Function(q) Math.Log(rankw(q)) + LogLike(i, q)).First()
                 For q = 0 To nrank - 1
-                    Dim h As Double = alpha * Math.Exp(-(q - winner) ^ 2 / (2 * sigma ^ 2))
+                    Dim h As Double = alpha * Math.Exp(-((q - winner) / (nrank - 1)) ^ 2 / (2 * sigma ^ 2))
                     For j = 0 To nitem - 1
                         If resp(i, j) < 0 Then Continue For
                         For k = 0 To ncat(j) - 1

@@ -165,4 +165,68 @@ Public Class LrtTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub SomDichotomousRunWithUniformTargetRepeatsItself()
+        Run(Sub()
+                Dim path = Book(0)
+                Setup(1, path, 0, 3)
+                Assert.Equal("Uniform distribution", Main.TargetCombo_SOM.Text)
+                Dim first As Double(,)
+                Using wb = Analyze(path, 1)
+                    Assert.Equal({"Data", "SOM Test", "SOM Item", "SOM Examinee", "SOM Summary"}, wb.Worksheets.Select(Function(w) w.Name).ToArray())
+                    first = Matrix(wb.Worksheet("SOM Item"), 3, 2, nitem, 3)
+                    For j = 0 To nitem - 1
+                        Assert.InRange(first(j, 2) - first(j, 0), 0.2, 1)
+                    Next
+                    Dim test = wb.Worksheet("SOM Test")
+                    Dim dist = TableRow(test, "LATENT RANK")
+                    For c = 2 To 4
+                        Assert.InRange(test.Cell(dist + 7, c).GetDouble(), 0.28, 0.39)
+                    Next
+                    Dim summary = wb.Worksheet("SOM Summary")
+                    Assert.Equal("Alpha_1", summary.Cell(12, 1).GetString())
+                    Assert.Equal(0.12, summary.Cell(15, 2).GetDouble())
+                End Using
+                Press(Main.AnalysisButton_SOM)
+                Using wb As New XLWorkbook(path)
+                    Assert.Equal(first, Matrix(wb.Worksheet("SOM Item (2)"), 3, 2, nitem, 3))
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SomGradedRunWithMonotoneAndFixedProfiles()
+        Run(Sub()
+                Dim path = Book(2, fill:=Sub(wb)
+                                             Dim fix = wb.Worksheets.Add("Fix")
+                                             fix.Cell(2, 1).Value = "Item" : fix.Cell(2, 2).Value = "Category"
+                                             For k = 1 To 3
+                                                 fix.Cell(2 + k, 2).Value = k
+                                                 For q = 1 To 3
+                                                     fix.Cell(2 + k, 2 + q).Value = If(k = q, 0.6, 0.2)
+                                                 Next
+                                             Next
+                                             fix.Cell(3, 1).Value = "Q3"
+                                         End Sub)
+                Setup(1, path, 2, 3)
+                Main.MonoIncCheckBox_SOM.Checked = True
+                Commit(Main.FixCombo_SOM, 2)
+                Press(Fixing.FixIRPSetButton)
+                Using wb = Analyze(path, 1)
+                    Dim icrp = Matrix(wb.Worksheet("SOM Category"), 3, 3, 3 * nitem, 3)
+                    Assert.Equal({0.6, 0.2, 0.2}, {icrp(6, 0), icrp(7, 0), icrp(8, 0)})
+                    Assert.Equal(0.6, icrp(8, 2))
+                    For j = 0 To nitem - 1
+                        For q = 0 To 2
+                            Assert.Equal(1.0, icrp(3 * j, q) + icrp(3 * j + 1, q) + icrp(3 * j + 2, q), 9)
+                        Next
+                        For q = 1 To 2
+                            Assert.True(icrp(3 * j + 2, q) >= icrp(3 * j + 2, q - 1) - 0.000000001)
+                            Assert.True(icrp(3 * j, q) <= icrp(3 * j, q - 1) + 0.000000001)
+                        Next
+                    Next
+                End Using
+            End Sub)
+    End Sub
+
 End Class
