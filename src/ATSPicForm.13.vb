@@ -82,7 +82,7 @@ Partial Public Class ATSPicForm
         dirname = Path.GetDirectoryName(TopForm.FilePathText.Text)
         ' This does nothing if the folder already exists; a PNG with the same name is overwritten
         ' on save.
-        Directory.CreateDirectory(dirname & "\masterymaps")
+        Directory.CreateDirectory(Path.Combine(dirname, "masterymaps"))
 
 
         For narrange = fromnum To tonum
@@ -264,7 +264,7 @@ Partial Public Class ATSPicForm
             ' Column 0 becomes the file name. One invalid character stops the whole run, and maps
             ' already saved are kept.
             If label.IndexOfAny(labelletters) < 0 Then
-                MapPicBox.Image.Save(dirname & "\masterymaps\" & label & ".png", ImageFormat.Png)
+                MapPicBox.Image.Save(Path.Combine(dirname, "masterymaps", label & ".png"), ImageFormat.Png)
             Else
                 MsgBox(mapnamecmt(0) & narrange & mapnamecmt(1) & label & mapnamecmt(2))
                 Exit Sub
