@@ -22,6 +22,7 @@ Public Class MapTests
                 End With
                 Dim map = Global.dalratec.My.MyProject.Forms.ATSPicForm
                 map.Show()
+                map.MapTypeCombo.SelectedIndex = 0
                 Press(map.MapClearButton)
                 Dim drawn = Pixels(map.MapPicBox)
                 Press(map.MapToRightButton)
