@@ -191,20 +191,34 @@ Partial Public Class TopForm
             Next
         Next
         If equating = 0 Then Exit Sub
+        ForEachFixRow(Sub(j, c, r)
+                          Dim k As Integer = If(polytomous = 0, 1, c)
+                          For q = 0 To nrank - 1
+                              With FixIRPForm.FixIRPGridView.Item(polytomous + 1 + q, r)
+                                  If k >= 0 AndAlso .Style.BackColor = Color.White Then
+                                      fixprof(j)(k, q) = CDbl(.Value)
+                                      If polytomous = 0 Then fixprof(j)(0, q) = 1 - fixprof(j)(1, q)
+                                  End If
+                              End With
+                          Next
+                      End Sub)
+        For j = 0 To nitem - 1
+            ApplyFixed(j)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Calls visit(item, category, grid row) for each row of the fixing window: one row per item,
+    ''' or one per category (found by name, -1 when unknown) for polytomous models.
+    ''' </summary>
+    Private Sub ForEachFixRow(ByVal visit As Action(Of Integer, Integer, Integer))
         With FixIRPForm.FixIRPGridView
             Dim r As Integer = 1
             For j = 0 To nitem - 1
                 Do
-                    Dim k As Integer = If(polytomous = 0, 1, Array.IndexOf(catname(j), CStr(.Item(1, r).Value)))
-                    For q = 0 To nrank - 1
-                        If k >= 0 AndAlso .Item(polytomous + 1 + q, r).Style.BackColor = Color.White Then
-                            fixprof(j)(k, q) = CDbl(.Item(polytomous + 1 + q, r).Value)
-                            If polytomous = 0 Then fixprof(j)(0, q) = 1 - fixprof(j)(1, q)
-                        End If
-                    Next
+                    visit(j, If(polytomous = 0, -1, Array.IndexOf(catname(j), CStr(.Item(1, r).Value))), r)
                     r += 1
                 Loop While polytomous = 1 AndAlso r < .RowCount AndAlso CStr(.Item(0, r).Value) = ""
-                ApplyFixed(j)
             Next
         End With
     End Sub
@@ -320,21 +334,26 @@ Partial Public Class TopForm
             Next
         Next
         Dim llold As Double = 0
+        Dim smooth(nexam - 1, nrank - 1) As Double
         For itr = 1 To 1000
             ShowPhase(strestimating, itr)
             Dim ll As Double = EStep()
+            For i = 0 To nexam - 1
+                For q = 0 To nrank - 1
+                    smooth(i, q) = 0
+                    For r = 0 To nrank - 1
+                        smooth(i, q) += filter(q, r) * memb(i, r)
+                    Next
+                Next
+            Next
             For j = 0 To nitem - 1
                 Dim w(nrank - 1) As Double
                 For q = 0 To nrank - 1
                     Dim num(ncat(j) - 1) As Double
                     For i = 0 To nexam - 1
                         If resp(i, j) < 0 Then Continue For
-                        Dim m As Double = 0
-                        For r = 0 To nrank - 1
-                            m += filter(q, r) * memb(i, r)
-                        Next
-                        num(resp(i, j)) += m
-                        w(q) += m
+                        num(resp(i, j)) += smooth(i, q)
+                        w(q) += smooth(i, q)
                     Next
                     If w(q) > 0 Then
                         For k = 0 To ncat(j) - 1

@@ -44,7 +44,8 @@ Partial Public Class TopForm
         AddTable(names(0), strtif(0), {strtheta, strtif(1)}, thetas.Select(Function(t) New Object() {t, tif(t)}))
         Dim fitrows()() As Double = Nothing
         If FitOutput = 1 Then
-            fitrows = FitIndices(Function(i, j, k) Enumerable.Range(0, quadtheta.Length).Sum(Function(t) post(i, t) * IrtProb(j, quadtheta(t), irtpar(j))(k)), Function(j) irtfree(j).Count(Function(f) f))
+            Dim probs = Enumerable.Range(0, nitem).Select(Function(j) quadtheta.Select(Function(t) IrtProb(j, t, irtpar(j))).ToArray()).ToArray()
+            fitrows = FitIndices(Function(i, j, k) Enumerable.Range(0, quadtheta.Length).Sum(Function(t) post(i, t) * probs(j)(t)(k)), Function(j) irtfree(j).Count(Function(f) f))
             AddTable(names(0), strtestfit, New Object() {""}.Concat(Ifitlabel), {New Object() {"Test"}.Concat(fitrows(nitem).Cast(Of Object)).ToArray()})
         End If
         'Item
@@ -162,28 +163,26 @@ Partial Public Class TopForm
             irtse(j) = Enumerable.Repeat(Double.NaN, irtpar(j).Length).ToArray()
         Next
         If equating = 0 Then Exit Sub
-        With FixIRPForm.FixIRPGridView
-            Dim r As Integer = 1
-            For j = 0 To nitem - 1
-                Do
-                    Dim k As Integer = If(polytomous = 0, 0, Array.IndexOf(catname(j), CStr(.Item(1, r).Value)))
-                    For p = 0 To nparam - 1
-                        Dim at As Integer = IrtIndex(j, p, k)
-                        If k >= 0 AndAlso at >= 0 AndAlso .Item(polytomous + 1 + p, r).Style.BackColor = Color.White Then
-                            irtpar(j)(at) = CDbl(.Item(polytomous + 1 + p, r).Value)
-                            irtfree(j)(at) = False
-                        End If
-                    Next
-                    r += 1
-                Loop While polytomous = 1 AndAlso r < .RowCount AndAlso CStr(.Item(0, r).Value) = ""
-                ' The fixing window takes all of an item's parameters or none.
-                If model = 1 AndAlso Not irtfree(j)(0) Then
-                    For k = 0 To ncat(j) - 2
-                        irtpar(j)(ncat(j) - 1 + k) *= -irtpar(j)(k)
-                    Next
-                End If
-            Next
-        End With
+        ForEachFixRow(Sub(j, c, r)
+                          Dim k As Integer = If(polytomous = 0, 0, c)
+                          For p = 0 To nparam - 1
+                              Dim at As Integer = If(k >= 0, IrtIndex(j, p, k), -1)
+                              With FixIRPForm.FixIRPGridView.Item(polytomous + 1 + p, r)
+                                  If at >= 0 AndAlso .Style.BackColor = Color.White Then
+                                      irtpar(j)(at) = CDbl(.Value)
+                                      irtfree(j)(at) = False
+                                  End If
+                              End With
+                          Next
+                      End Sub)
+        ' The fixing window takes all of an item's parameters or none.
+        For j = 0 To nitem - 1
+            If model = 1 AndAlso Not irtfree(j)(0) Then
+                For k = 0 To ncat(j) - 2
+                    irtpar(j)(ncat(j) - 1 + k) *= -irtpar(j)(k)
+                Next
+            End If
+        Next
     End Sub
 
     ''' <summary>Weak priors: slopes and locations near the scale, c and d inside (0, 1) with c &lt; d, e above 0.</summary>

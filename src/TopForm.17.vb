@@ -62,14 +62,19 @@ Partial Public Class TopForm
         End If
         Dim rnd As New Random(1)
         x = AtsGenetic(x, rnd)
-        Dim history As New List(Of Object()) From {New Object() {0, AtsStress(x)}}
+        Dim stress As Double = AtsStress(x)
+        Dim history As New List(Of Object()) From {New Object() {0, stress}}
         Dim stepsize As Double = sdmalpha
         For itr = 1 To nsdm
             If itr Mod 10 = 0 Then ShowPhase(strcomputing, itr)
             Dim trial = AtsDescend(x, stepsize)
-            If AtsStress(trial) < AtsStress(x) Then x = trial
+            Dim trialstress As Double = AtsStress(trial)
+            If trialstress < stress Then
+                x = trial
+                stress = trialstress
+            End If
             stepsize *= sdmbeta
-            If itr Mod 10 = 0 Then history.Add(New Object() {itr, AtsStress(x)})
+            If itr Mod 10 = 0 Then history.Add(New Object() {itr, stress})
         Next
 
         'model fit
@@ -94,7 +99,7 @@ Partial Public Class TopForm
         Dim matrix = Function(m(,) As Double) itemorder.Select(Function(k) New Object() {itemname(k)}.Concat(itemorder.Select(Function(j) CObj(m(k, j)))).ToArray())
         'Test
         AddSimpleStats(names(0))
-        Dim summary() As Object = {AtsStress(x), kept / triples, diffs.Average(), Math.Sqrt(diffs.Average(Function(v) v * v))}
+        Dim summary() As Object = {stress, kept / triples, diffs.Average(), Math.Sqrt(diffs.Average(Function(v) v * v))}
         AddTable(names(0), stratssummary, {"", strest}, Enumerable.Range(0, 4).Select(Function(m) New Object() {Tatslabelpre(m), summary(m)}))
         Dim sga() As Object = {Nothing, npop, ngen, Nothing, Nothing, survivalrate, Nothing, nelite}
         AddTable(names(0), Ssgalabel(0, 0), {"", strest}, Enumerable.Range(1, 7).Select(Function(m) New Object() {Ssgalabel(m, 0), If(sga(m), Ssgalabel(m, 1))}))
