@@ -60,6 +60,18 @@ Public Class StartTests
                     Assert.Equal("Key", .Item(1, 1).Value)
                     Assert.Equal("Q2", .Item(3, 2).Value)
                     Assert.Equal("c", .Item(5, 6).Value)
+                    Using bmp As New Bitmap(.Width, .Height)
+                        .DrawToBitmap(bmp, New Rectangle(0, 0, .Width, .Height))
+                        Dim cell = .GetCellDisplayRectangle(1, 1, False)
+                        Dim back = bmp.GetPixel(cell.Left + 2, cell.Top + 2)
+                        Dim ink = 0
+                        For x = cell.Left + 2 To cell.Right - 3
+                            For y = cell.Top + 2 To cell.Bottom - 3
+                                If bmp.GetPixel(x, y) <> back Then ink += 1
+                            Next
+                        Next
+                        Assert.True(ink > 10, "the cell holding ""Key"" is drawn with no text")
+                    End Using
                 End With
                 Assert.False(Main.Enabled)
             End Sub)
