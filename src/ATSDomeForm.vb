@@ -244,9 +244,8 @@ Public Class ATSDomeForm
             For nd = 1 To ndim
                 ' The item vector is scaled to unit length, then by punit. Example: (0.3, 0.4, 0)
                 ' gives lensq 0.25 and length 0.5, so ats = (54, 72, 0) and dom = (108, 144, 0).
-                ' When all three values are zero, this is 0/0 and the dome and label coordinates
-                ' become NaN.
-                odom(itemno - 1, nd - 1) = ATScoordForm.ATScoordGridView.Item(nd, itemno).value / Math.Sqrt(lensq(itemno - 1)) * punit 'Dome coordinate of itemno
+                ' An item at the origin has no direction, so its dome and label points stay there.
+                odom(itemno - 1, nd - 1) = If(lensq(itemno - 1) = 0, 0, ATScoordForm.ATScoordGridView.Item(nd, itemno).value / Math.Sqrt(lensq(itemno - 1)) * punit) 'Dome coordinate of itemno
                 ' The label sits 5% beyond the dome point along the same direction. Example: dom
                 ' (108, 144, 0) gives lbl (113.4, 151.2, 0).
                 olbl(itemno - 1, nd - 1) = odom(itemno - 1, nd - 1) * 1.05 'Label position

@@ -306,7 +306,7 @@ Partial Public Class ATSPicForm
                             End If
                         Next j
                     Next k
-                    If dispshade = 1 Then
+                    If maptype = 1 AndAlso dispshade = 1 Then
                         Call gMap.FillPolygon(New SolidBrush(Color.FromArgb(trgbA0, trgbR, trgbG, trgbB)), ptsp, FillMode.Winding)
                     '*** E2007/11/8
                     End If

@@ -47,8 +47,9 @@ Partial Public Class ATSPicForm
 
         ' Rows 1 to RowCount-1 are the choosable respondents; row 0 is never drawn.
         nres = ResponseForm.ResponseGridView.RowCount - 1
-        fromnum = FromTextBox.Text
-        tonum = ToTextBox.Text
+        ' Val reads an emptied box as 0, which is out of range below.
+        fromnum = Val(FromTextBox.Text)
+        tonum = Val(ToTextBox.Text)
         ' An out-of-range start resets the box to 1 and aborts before any file is written.
         Select Case fromnum
             Case Is < 1, Is > nres

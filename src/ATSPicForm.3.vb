@@ -66,7 +66,8 @@ Partial Public Class ATSPicForm
                     ats(i - 1, j - 1) = oats(i - 1, j - 1) * punit
                 Next
                 For j = 1 To ndim
-                    odom(i - 1, j - 1) = oats(i - 1, j - 1) / Math.Sqrt(lensq(i - 1))
+                    ' An item at the origin has no direction, so its dome point stays there.
+                    odom(i - 1, j - 1) = If(lensq(i - 1) = 0, 0, oats(i - 1, j - 1) / Math.Sqrt(lensq(i - 1)))
                     ' Top-view point: the first ndim-1 coordinates are the unit direction and the
                     ' last is 1 minus the length. Row (0.3, 0, 0.4) has length 0.5, giving odom
                     ' (0.6, 0, 0.8) and otpg (0.6, 0, 0.5).
@@ -1014,14 +1015,14 @@ Partial Public Class ATSPicForm
                                 Next
                             Next
                             ' After sorting by the summed z of bottom and top, the two largest are
-                            ' drawn. When those two tie, the one at ipa(1) is drawn as well.
+                            ' drawn. When the next one ties with the second, ipa(1) is drawn as well.
                             Array.Sort(pb, ipa)
 
                             For i = 3 To 4
                                 .DrawLine(framepen, (axs(ipa(i - 1) - 1, 0, 0)), (-axs(ipa(i - 1) - 1, 0, 1)), (axs(ipa(i - 1) - 1, 1, 0)), (-axs(ipa(i - 1) - 1, 1, 1)))
                             Next
 
-                            If pb(3) = pb(2) Then
+                            If pb(2) = pb(1) Then
                                 .DrawLine(framepen, (axs(ipa(1) - 1, 0, 0)), (-axs(ipa(1) - 1, 0, 1)), (axs(ipa(1) - 1, 1, 0)), (-axs(ipa(1) - 1, 1, 1)))
                             End If
 

@@ -134,7 +134,10 @@ Public Class AtsTests
                     Next
                 Next
                 Assert.True(colored > 100)
-                map.FromTextBox.Text = "1"
+                map.FromTextBox.Text = ""
+                Press(map.MasterySaveButton)
+                Assert.Equal("Specify the first number within the range of [1, 200].", Messages.Last())
+                Assert.Equal("1", map.FromTextBox.Text)
                 map.ToTextBox.Text = "2"
                 Press(map.MasterySaveButton)
                 Dim folder = IO.Path.Combine(IO.Path.GetDirectoryName(path), "masterymaps")

@@ -37,4 +37,31 @@ Public Class MapTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub BothMapsDrawAnItemAtTheOrigin()
+        Run(Sub()
+                With Global.dalratec.My.MyProject.Forms.ATScoordForm.ATScoordGridView
+                    .ColumnCount = 4
+                    .RowCount = 3
+                    For j = 0 To 3
+                        .Item(j, 1).Value = If(j = 0, "Q1", CObj(0.0))
+                        .Item(j, 2).Value = If(j = 0, "Q2", CObj(0.5))
+                    Next
+                End With
+                Dim dome = Global.dalratec.My.MyProject.Forms.ATSDomeForm
+                dome.Show()
+                Press(dome.RadialClearButton)
+                Assert.True(dome.RadialCopyButton.Enabled)
+                dome.Hide()
+                Dim map = Global.dalratec.My.MyProject.Forms.ATSPicForm
+                map.Show()
+                For t = 0 To 2
+                    map.MapTypeCombo.SelectedIndex = t
+                    Press(map.MapClearButton)
+                    Assert.True(map.PropertyGroupBox.Enabled)
+                Next
+                map.Hide()
+            End Sub)
+    End Sub
+
 End Class
