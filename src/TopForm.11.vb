@@ -76,7 +76,7 @@ Partial Public Class TopForm
         FixCombo_IRT.Text = FixParamComboTop
     End Sub
 
-    Private Sub ParamCombo_IRT_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ParamCombo_IRT.Click
+    Private Sub ParamCombo_IRT_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles ParamCombo_IRT.DropDown
         ParamCombo_IRT.Items.Insert(0, paramcomboIRTtop)
     End Sub
 

@@ -437,7 +437,7 @@ Partial Public Class TopForm
         End If
     End Sub
 
-    Private Sub TargetCombo_GTM_Click1(ByVal sender As Object, ByVal e As EventArgs) Handles TargetCombo_GTM.Click
+    Private Sub TargetCombo_GTM_DropDown(ByVal sender As Object, ByVal e As EventArgs) Handles TargetCombo_GTM.DropDown
         TargetCombo_GTM.Items.Insert(0, targetcombotop)
     End Sub
 

@@ -83,8 +83,8 @@ Partial Public Class TopForm
         End If
     End Sub
 
-    Private Sub TargetCombo_SOM_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TargetCombo_SOM.Click
-        ' Adds an entry at index 0 each time the list is clicked. DropDownClosed removes it, so
+    Private Sub TargetCombo_SOM_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles TargetCombo_SOM.DropDown
+        ' Adds an entry at index 0 each time the list opens. DropDownClosed removes it, so
         ' while the list is open every real target sits one index higher.
         TargetCombo_SOM.Items.Insert(0, targetcombotop)
     End Sub

@@ -34,7 +34,7 @@ Public Class ComboTests
                                    End Sub)
                 SelectAll(path, "Data", False)
                 Dim combo = Main.ParamCombo_IRT
-                Press(combo)
+                Raise(combo, "OnDropDown", EventArgs.Empty)
                 Assert.Equal("Model parameters", combo.Items(0))
                 combo.SelectedIndex = 0
                 Raise(combo, "OnDropDownClosed", EventArgs.Empty)
@@ -42,11 +42,31 @@ Public Class ComboTests
                 Assert.Equal("A, B, C", combo.Text)
 
                 Main.FixCombo_IRT.SelectedIndex = 2
-                Press(combo)
+                Raise(combo, "OnDropDown", EventArgs.Empty)
                 combo.SelectedIndex = 4
                 Raise(combo, "OnDropDownClosed", EventArgs.Empty)
                 Assert.Equal("A, B, C, D, E", combo.Text)
                 Assert.Equal(0, Main.FixCombo_IRT.SelectedIndex)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TargetCaptionComesWhenTheListOpensAndGoesWhenItCloses()
+        Run(Sub()
+                SelectAll(NewBook(Sub(wb) AddAnswers(wb, "Data", labels, answers)), "Data", False)
+                For Each combo In {Main.TargetCombo_GTM, Main.TargetCombo_SOM, Main.ParamCombo_IRT}
+                    Dim items = combo.Items.Cast(Of String).ToArray()
+                    ' Opened and closed with the keyboard: no click.
+                    Raise(combo, "OnDropDown", EventArgs.Empty)
+                    Raise(combo, "OnDropDownClosed", EventArgs.Empty)
+                    Assert.Equal(items, combo.Items.Cast(Of String).ToArray())
+                    ' Opened and closed with two clicks.
+                    Press(combo)
+                    Raise(combo, "OnDropDown", EventArgs.Empty)
+                    Press(combo)
+                    Raise(combo, "OnDropDownClosed", EventArgs.Empty)
+                    Assert.Equal(items, combo.Items.Cast(Of String).ToArray())
+                Next
             End Sub)
     End Sub
 
