@@ -28,6 +28,7 @@ Partial Public Class TopForm
             Case DataSheetNameCombo.Text
                 MsgBox(fixformcmt(0))
                 FixCombo_GTM.SelectedIndex = 0
+                equating = 0
                 Exit Sub
             Case Else
                 equating = 1
@@ -63,7 +64,7 @@ Partial Public Class TopForm
         For j1 = 2 To k1 + 1
             ' Blank item-name cells take the name from the row above, so every category row of an
             ' item still matches by name below.
-            If (datasheet(j1, 1) = "") Then
+            If (CStr(datasheet(j1, 1)) = "") Then
                 datasheet(j1, 1) = datasheet(j1 - 1, 1)
             End If
         Next j1
@@ -265,6 +266,16 @@ Partial Public Class TopForm
                                             GoTo ResetCombos
                                         End If
                                     Case (datarank(i - 1) - 1)
+                                        ' Given values past one would leave a negative remainder.
+                                        If trsum > 1 Then
+                                            Select Case english
+                                                Case 0
+                                                    MsgBox(fixicrpsumcmt(0) & i & fixicrpsumcmt(1) & .Item(0, datacolumn(i - 1)).Value & fixicrpsumcmt(2) & j & fixicrpsumcmt(3))
+                                                Case 1
+                                                    MsgBox(fixicrpsumcmt(0) & j & fixicrpsumcmt(1) & i & fixicrpsumcmt(2) & .Item(0, datacolumn(i - 1)).Value & fixicrpsumcmt(3))
+                                            End Select
+                                            GoTo ResetCombos
+                                        End If
                                         For k = 1 To datarank(i - 1)
                                             With .Item(j + 1, datacolumn(i - 1) + k - 1)
                                                 If .FormattedValue = "" Then
@@ -325,6 +336,7 @@ Partial Public Class TopForm
 ' Any failed check resets all three fixed-value combos to their top entry and re-enables the main
 ' form.
 ResetCombos:
+        equating = 0
         FixCombo_GTM.SelectedIndex = 0
         FixCombo_SOM.SelectedIndex = 0
         FixCombo_IRT.SelectedIndex = 0

@@ -34,6 +34,7 @@ Partial Public Class TopForm
             ' The sheet holding the response data cannot also serve as the fixed-profile sheet.
             MsgBox(fixformcmt(0))
             FixCombo_SOM.SelectedIndex = 0
+            equating = 0
             Exit Sub
         Else
             equating = 1
@@ -71,7 +72,7 @@ Partial Public Class TopForm
         For k = 2 To n + 1
             ' A blank item cell takes the name from the row above, so each category row can be
             ' matched to its item.
-            If RangeArray(k, 1) = "" Then
+            If CStr(RangeArray(k, 1)) = "" Then
                 RangeArray(k, 1) = RangeArray(k - 1, 1)
             End If
         Next
@@ -293,6 +294,16 @@ Partial Public Class TopForm
                                     ' Example: three categories holding 0.2, 0.5 and a blank; the
                                     ' blank becomes 1 - 0.7 = 0.3 and is marked blue as fixed.
                                     Case Column1(k0 - 1) - 1
+                                        ' Given values past one would leave a negative remainder.
+                                        If sumgomi > 1 Then
+                                            Select Case english
+                                                Case 0
+                                                    MsgBox(fixicrpsumcmt(0) & k0 & fixicrpsumcmt(1) & .Item(0, idx(k0 - 1)).Value & fixicrpsumcmt(2) & m & fixicrpsumcmt(3))
+                                                Case 1
+                                                    MsgBox(fixicrpsumcmt(0) & m & fixicrpsumcmt(1) & k0 & fixicrpsumcmt(2) & .Item(0, idx(k0 - 1)).Value & fixicrpsumcmt(3))
+                                            End Select
+                                            GoTo ExamineError
+                                        End If
                                         For kk As Integer = 1 To Column1(k0 - 1)
                                             With .Item(m + 1, idx(k0 - 1) + kk - 1)
                                                 If .FormattedValue = "" Then
@@ -357,6 +368,7 @@ Partial Public Class TopForm
 ' On any validation error, all three fix combos return to their top entry and the form is
 ' re-enabled, so no partly checked profile remains selected.
 ExamineError:
+        equating = 0
         FixCombo_GTM.SelectedIndex = 0
         FixCombo_SOM.SelectedIndex = 0
         FixCombo_IRT.SelectedIndex = 0

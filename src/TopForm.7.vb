@@ -17,6 +17,7 @@ Partial Public Class TopForm
             Case DataSheetNameCombo.Text
                 MsgBox(fixformcmt(0))
                 FixCombo_IRT.SelectedIndex = 0
+                equating = 0
 
             Case Else
                 equating = 1
@@ -58,9 +59,10 @@ Partial Public Class TopForm
 
                 ' Range.Value is 1-based. A blank item cell takes the name from the row above, so
                 ' an item name need only appear on its first category row. Empty cells come back
-                ' as Nothing, which compares equal to "".
+                ' as Nothing, which CStr turns into "", and numbers as Double, which it turns into
+                ' their text.
                 For i As Integer = 2 To norder + 1
-                    If cell_Fix(i, 1) = "" Then
+                    If CStr(cell_Fix(i, 1)) = "" Then
                         cell_Fix(i, 1) = cell_Fix(i - 1, 1)
                     End If
                 Next
@@ -446,6 +448,7 @@ Partial Public Class TopForm
                 Exit Sub
 
 AfterSet1:
+                equating = 0
 
                 ' On any rejected item, all three fix selectors return to the top entry and the
                 ' main form is enabled again; the grid is not shown.

@@ -18,6 +18,7 @@ Partial Public Class TopForm
                 ' Setting SelectedIndex in code does not raise SelectionChangeCommitted, so this
                 ' reset does not re-enter the handler.
                 FixCombo_ATS.SelectedIndex = 0
+                equating = 0
                 Exit Sub
             Case Else
                 equating = 1
@@ -50,7 +51,7 @@ Partial Public Class TopForm
             ' A blank label cell inherits the label of the row above, so every coordinate row can
             ' be matched to an item by column 1. The loop starts at r = 2, so r - 1 is always a
             ' valid row.
-            If entireArray(r, 1) = "" Then entireArray(r, 1) = entireArray(r - 1, 1)
+            If CStr(entireArray(r, 1)) = "" Then entireArray(r, 1) = entireArray(r - 1, 1)
         Next
         ' The workbook is closed without saving, so the source file is never changed.
         objBook.Close(False)
@@ -248,6 +249,7 @@ Partial Public Class TopForm
 Loop1:
         ' This is reached on any coordinate error or when fewer than two items are fixed. It
         ' clears all four fix selections.
+        equating = 0
         FixCombo_GTM.SelectedIndex = 0
         FixCombo_SOM.SelectedIndex = 0
         FixCombo_IRT.SelectedIndex = 0

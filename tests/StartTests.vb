@@ -190,4 +190,50 @@ Public Class StartTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub FixingSheetsWithNumberedItemsAreReadAndAnOverfullRemainderIsRefused()
+        Run(Sub()
+                Dim path = NewBook(Sub(wb)
+                                       AddAnswers(wb, "Data", {"1", "2", "3"}, {{1, 2, 3}, {2, 3, 1}, {3, 1, 2}, {1, 1, 1}})
+                                       Dim icrp = wb.Worksheets.Add("ICRP")
+                                       icrp.Cell(2, 1).Value = "Item" : icrp.Cell(2, 2).Value = "Category"
+                                       icrp.Cell(3, 1).Value = 1
+                                       For k = 1 To 3
+                                           icrp.Cell(2 + k, 2).Value = k
+                                       Next
+                                       icrp.Cell(3, 3).Value = 0.7 : icrp.Cell(4, 3).Value = 0.6
+                                       Dim par = wb.Worksheets.Add("Param")
+                                       par.Cell(2, 1).Value = "Item"
+                                       par.Cell(3, 1).Value = 2 : par.Cell(3, 2).Value = 1.5 : par.Cell(3, 3).Value = -0.5 : par.Cell(3, 4).Value = 0.1
+                                       Dim crd = wb.Worksheets.Add("Coord")
+                                       crd.Cell(2, 1).Value = "Item"
+                                       For i = 1 To 2
+                                           crd.Cell(2 + i, 1).Value = i : crd.Cell(2 + i, 2).Value = 0.1 : crd.Cell(2 + i, 3).Value = 0.2 : crd.Cell(2 + i, 4).Value = 0.3
+                                       Next
+                                   End Sub)
+                SelectAll(path, "Data", False)
+                Dim overfull = "In rank ( 1 ) of the 1-th item ( 1 ), the sum of the rank reference elements must be 1.00."
+                Main.ModelCombo_GTM.SelectedIndex = 2
+                Main.NRankTextBox_GTM.Text = "2"
+                Commit(Main.FixCombo_GTM, 2)
+                Assert.Equal(overfull, Messages.Last())
+                Assert.Equal(0, Main.FixCombo_GTM.SelectedIndex)
+                Main.AnalysisTabControl.SelectedIndex = 1
+                Main.ModelCombo_SOM.SelectedIndex = 2
+                Main.NRankTextBox_SOM.Text = "2"
+                Messages.Clear()
+                Commit(Main.FixCombo_SOM, 2)
+                Assert.Equal({overfull}, Messages)
+                Assert.False(Fixing.Visible)
+
+                Commit(Main.FixCombo_IRT, 3)
+                Assert.True(Fixing.Visible)
+                Assert.Equal(1.5, Fixing.FixIRPGridView.Item(1, 2).Value)
+                Press(Fixing.FixIRPSetButton)
+                Commit(Main.FixCombo_ATS, 4)
+                Assert.Equal(0.2, Fixing.FixIRPGridView.Item(2, 2).Value)
+                Press(Fixing.FixIRPSetButton)
+            End Sub)
+    End Sub
+
 End Class
