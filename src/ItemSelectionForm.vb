@@ -91,9 +91,13 @@ Public Class ItemSelectionForm
         End With
         ' missing indicator
         Select Case MissingCombo.SelectedIndex
-            ' The first entry restores the initial value and leaves the main form's ORP checkboxes
-            ' disabled. Only the blank or dot indicator enables them.
-            Case 0 : missindex = "hanako example" : Exit Sub
+            ' The first entry restores the initial value and disables the main form's ORP
+            ' checkboxes again. Only the blank or dot indicator enables them.
+            Case 0
+                missindex = "hanako example"
+                TopForm.ORPCheckBox_GTM.Enabled = False
+                TopForm.ORPCheckBox_SOM.Enabled = False
+                Exit Sub
             Case 1 : missindex = ""
             Case 2 : missindex = "."
             Case Else
@@ -204,7 +208,7 @@ Public Class ItemSelectionForm
             ItemSelectSetButton.Enabled = False
             With ItemSelectionGridView
                 .RowCount = 0
-                .ColumnCount = 6
+                .ColumnCount = 5 + scoring
                 .Enabled = False
             End With
             Select Case scoring
@@ -490,38 +494,42 @@ leftup:
 
         ' 選択した範囲をオブジェクトに移す。
         allbookarr = New Excel.Application()
-        allbook = allbookarr.Workbooks.Open(TopForm.FilePathText.Text)
-        allbookarr.Visible = False
-        allsheet = allbook.Worksheets(TopForm.DataSheetNameCombo.Text)
-        With allsheet
-            ' Preview indices double as 1-based sheet row and column numbers, which is why row 0
-            ' and column 0 of the preview hold headers. The item count comes from the label run,
-            ' not the painted block: labels from column 3 to column 12 give testlength 10.
-            itemnumber = .Cells(bluerow, skycol).End(Excel.XlDirection.xlToRight).column  '各行の最後の項目番号
-            testlength = itemnumber - skycol + 1
-            ' The examinee count comes from the ID column run: IDs from row 4 down to row 103 give
-            ' 100.
-            totalnumber = .Cells(skyrow, bluecol).End(Excel.XlDirection.xlDown).row - skyrow + 1 '総データ数
-            ' A multi-cell Range.Value returns a 1-based 2-D array, so part1(1, 1) is the top-left
-            ' answer.
-            part1 = .Range(.Cells(skyrow, skycol), .Cells(skyrow + totalnumber - 1, skycol + testlength - 1)).Value
-            part11 = .Range(.Cells(bluerow, skycol), .Cells(bluerow, itemnumber)).Value
-            ' Without a correct-answer row, orarow is 1 here. The values read are only shown when
-            ' scoring is 1.
-            part12 = .Range(.Cells(orarow, skycol), .Cells(orarow, itemnumber)).Value
-        End With
-
-
-        allbook.Close(False)
-        allbookarr.Quit()
+        allbook = Nothing
+        Try
+            allbook = allbookarr.Workbooks.Open(TopForm.FilePathText.Text)
+            allbookarr.Visible = False
+            allsheet = allbook.Worksheets(TopForm.DataSheetNameCombo.Text)
+            With allsheet
+                ' Preview indices double as 1-based sheet row and column numbers, which is why row 0
+                ' and column 0 of the preview hold headers. The item count comes from the label run,
+                ' not the painted block: labels from column 3 to column 12 give testlength 10.
+                itemnumber = .Cells(bluerow, skycol).End(Excel.XlDirection.xlToRight).column  '各行の最後の項目番号
+                testlength = itemnumber - skycol + 1
+                ' The examinee count comes from the ID column run: IDs from row 4 down to row 103 give
+                ' 100.
+                totalnumber = .Cells(skyrow, bluecol).End(Excel.XlDirection.xlDown).row - skyrow + 1 '総データ数
+                ' A multi-cell Range.Value returns a 1-based 2-D array, so part1(1, 1) is the top-left
+                ' answer.
+                part1 = .Range(.Cells(skyrow, skycol), .Cells(skyrow + totalnumber - 1, skycol + testlength - 1)).Value
+                part11 = .Range(.Cells(bluerow, skycol), .Cells(bluerow, itemnumber)).Value
+                ' Without a correct-answer row, orarow is 1 here. The values read are only shown when
+                ' scoring is 1.
+                part12 = .Range(.Cells(orarow, skycol), .Cells(orarow, itemnumber)).Value
+            End With
+        Finally
+            If allbook IsNot Nothing Then allbook.Close(False)
+            allbookarr.Quit()
+        End Try
         allbook = Nothing
         allsheet = Nothing
 
 
         ' Part1, Part11, Part12
         With ItemSelectionGridView
-            ' Clearing to zero first drops the values left from an earlier read.
+            ' Clearing to zero first drops the values and category columns left from an earlier
+            ' read.
             .RowCount = 0
+            .ColumnCount = 5 + scoring
             .RowCount = testlength
             ReDim datacmyt(totalnumber - 1, testlength - 1)
             ReDim labelcmyt(testlength - 1)

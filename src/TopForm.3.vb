@@ -25,87 +25,90 @@ Partial Public Class TopForm
             Exit Sub
         End If
         Dim xlApp As New Microsoft.Office.Interop.Excel.Application
-        Dim xlBook As Workbook = xlApp.Workbooks.Open(buf)
+        Dim xlBook As Workbook = Nothing
+        Try
+            xlBook = xlApp.Workbooks.Open(buf)
 
-        xlApp.Visible = False
+            xlApp.Visible = False
 
-        With DataSheetNameCombo
-            With .Items
-                .Clear()
-                ' Index 0 is always the placeholder entry, and combo index i corresponds to
-                ' Sheets(i) because Excel collections are 1-based.
-                .Add(DataWSComboTop)
-                For i = 1 To xlBook.Sheets.Count Step 1
-                    .Add(xlBook.Sheets(i).name)
-                Next
+            With DataSheetNameCombo
+                With .Items
+                    .Clear()
+                    ' Index 0 is always the placeholder entry, and combo index i corresponds to
+                    ' Sheets(i) because Excel collections are 1-based.
+                    .Add(DataWSComboTop)
+                    For i = 1 To xlBook.Sheets.Count Step 1
+                        .Add(xlBook.Sheets(i).name)
+                    Next
+                End With
+                ' A programmatic SelectedIndex does not raise SelectionChangeCommitted, so refilling
+                ' never triggers a sheet preview.
+                .SelectedIndex = 0
+                .Enabled = True
             End With
-            ' A programmatic SelectedIndex does not raise SelectionChangeCommitted, so refilling
-            ' never triggers a sheet preview.
-            .SelectedIndex = 0
-            .Enabled = True
-        End With
 
-        With FixCombo_GTM
-            With .Items
-                .Clear()
-                .Add(FixIRPComboTop)
-                For i = 1 To xlBook.Sheets.Count Step 1
-                    .Add(xlBook.Sheets(i).name)
-                Next
+            With FixCombo_GTM
+                With .Items
+                    .Clear()
+                    .Add(FixIRPComboTop)
+                    For i = 1 To xlBook.Sheets.Count Step 1
+                        .Add(xlBook.Sheets(i).name)
+                    Next
+                End With
+                .SelectedIndex = 0
             End With
-            .SelectedIndex = 0
-        End With
 
-        With FixCombo_SOM
-            With .Items
-                .Clear()
-                .Add(FixIRPComboTop)
-                For i = 1 To xlBook.Sheets.Count Step 1
-                    .Add(xlBook.Sheets(i).name)
-                Next
+            With FixCombo_SOM
+                With .Items
+                    .Clear()
+                    .Add(FixIRPComboTop)
+                    For i = 1 To xlBook.Sheets.Count Step 1
+                        .Add(xlBook.Sheets(i).name)
+                    Next
+                End With
+                .SelectedIndex = 0
             End With
-            .SelectedIndex = 0
-        End With
 
-        With ParamCombo_IRT
-            With .Items
-                .Clear()
-                ' paramcombolistIRT is zero-based, so the 1-based loop reads element i - 1.
-                For i = 1 To paramcombolistIRT.Length Step 1
-                    .Add(paramcombolistIRT(i - 1))
-                Next
+            With ParamCombo_IRT
+                With .Items
+                    .Clear()
+                    ' paramcombolistIRT is zero-based, so the 1-based loop reads element i - 1.
+                    For i = 1 To paramcombolistIRT.Length Step 1
+                        .Add(paramcombolistIRT(i - 1))
+                    Next
+                End With
+                ' nparamdefaultindex must be below paramcombolistIRT.Length, or setting SelectedIndex
+                ' throws.
+                .SelectedIndex = nparamdefaultindex
             End With
-            ' nparamdefaultindex must be below paramcombolistIRT.Length, or setting SelectedIndex
-            ' throws.
-            .SelectedIndex = nparamdefaultindex
-        End With
 
-        With FixCombo_IRT
-            With .Items
-                .Clear()
-                .Add(FixParamComboTop)
-                For i = 1 To xlBook.Sheets.Count Step 1
-                    .Add(xlBook.Sheets(i).name)
-                Next
+            With FixCombo_IRT
+                With .Items
+                    .Clear()
+                    .Add(FixParamComboTop)
+                    For i = 1 To xlBook.Sheets.Count Step 1
+                        .Add(xlBook.Sheets(i).name)
+                    Next
+                End With
+                .SelectedIndex = 0
             End With
-            .SelectedIndex = 0
-        End With
 
-        With FixCombo_ATS
-            With .Items
-                .Clear()
-                .Add(FixCoordComboTop)
-                For i = 1 To xlBook.Sheets.Count Step 1
-                    .Add(xlBook.Sheets(i).name)
-                Next
+            With FixCombo_ATS
+                With .Items
+                    .Clear()
+                    .Add(FixCoordComboTop)
+                    For i = 1 To xlBook.Sheets.Count Step 1
+                        .Add(xlBook.Sheets(i).name)
+                    Next
+                End With
+                .SelectedIndex = 0
             End With
-            .SelectedIndex = 0
-        End With
-
-        ' The workbook is closed without saving before Excel quits, so the source file is never
-        ' modified.
-        xlBook.Close(False)
-        xlApp.Quit()
+        Finally
+            ' The workbook is closed without saving before Excel quits, so the source file is never
+            ' modified; this happens also when opening or reading throws.
+            If xlBook IsNot Nothing Then xlBook.Close(False)
+            xlApp.Quit()
+        End Try
 
         xlBook = Nothing
         xlApp = Nothing
@@ -258,23 +261,26 @@ Partial Public Class TopForm
         xlApp = New Microsoft.Office.Interop.Excel.Application
         ' The workbook is reopened from the path text, so the file must still exist there when a
         ' sheet is chosen.
-        xlBook = xlApp.Workbooks.Open(FilePathText.Text)
+        xlBook = Nothing
+        Try
+            xlBook = xlApp.Workbooks.Open(FilePathText.Text)
 
-        xlApp.Visible = False
+            xlApp.Visible = False
 
-        xlWorksheet = xlBook.Worksheets(DataSheetNameCombo.Text)
+            xlWorksheet = xlBook.Worksheets(DataSheetNameCombo.Text)
 
-        ' Only the top-left 20 rows by 10 columns are previewed. The grid is sized one larger in
-        ' each direction for the header row and column.
-        nwscol = 10
-        nwsrow = 20
+            ' Only the top-left 20 rows by 10 columns are previewed. The grid is sized one larger in
+            ' each direction for the header row and column.
+            nwscol = 10
+            nwsrow = 20
 
-        ' Range.Value on a multi-cell range returns a 1-based 2D array indexed (row, column), so
-        ' wsarray(1, 1) is cell A1 and wsarray(20, 10) is J20.
-        wsarray = xlWorksheet.Range(xlWorksheet.Cells(1, 1), xlWorksheet.Cells(nwsrow, nwscol)).Value
-
-        xlBook.Close(False)
-        xlApp.Quit
+            ' Range.Value on a multi-cell range returns a 1-based 2D array indexed (row, column), so
+            ' wsarray(1, 1) is cell A1 and wsarray(20, 10) is J20.
+            wsarray = xlWorksheet.Range(xlWorksheet.Cells(1, 1), xlWorksheet.Cells(nwsrow, nwscol)).Value
+        Finally
+            If xlBook IsNot Nothing Then xlBook.Close(False)
+            xlApp.Quit
+        End Try
         xlWorksheet = Nothing
 
         With ff

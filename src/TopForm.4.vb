@@ -45,22 +45,30 @@ Partial Public Class TopForm
 
         'dataファイルの内容を配列にコピー
         Dim myExcel As New Excel.Application
-        Dim myBooks As Workbook
-        myBooks = myExcel.Workbooks.Open(FilePathText.Text)
-        myExcel.Visible = False
-        Dim mySheet2 As Worksheet = CType(myBooks.Worksheets(FixCombo_GTM.Text), Worksheet)
+        Dim myBooks As Workbook = Nothing
+        Dim mySheet2 As Worksheet
         Dim i1 As Integer = 2
         Dim j1, k1 As Integer
         Dim datasheet(,) As Object
         Dim Area As Range
-        With mySheet2
-            ' End(xlDown) stops at the last contiguous filled cell in the item column, or the
-            ' category column when polytomous. If rows 2 to 11 are filled, k1 is 9 and datasheet
-            ' row 1 is the header row.
-            k1 = .Cells(i1, polytomous + 1).End(XlDirection.xlDown).row - i1
-            Area = .Range(.Cells(i1, 1), .Cells(i1 + k1, polytomous + 1 + nrank))
-        End With
-        datasheet = Area.Value()
+        ' Excel is closed and quit here, also when opening or reading throws, and before any
+        ' check that jumps to ResetCombos. Closing with False discards any changes.
+        Try
+            myBooks = myExcel.Workbooks.Open(FilePathText.Text)
+            myExcel.Visible = False
+            mySheet2 = CType(myBooks.Worksheets(FixCombo_GTM.Text), Worksheet)
+            With mySheet2
+                ' End(xlDown) stops at the last contiguous filled cell in the item column, or the
+                ' category column when polytomous. If rows 2 to 11 are filled, k1 is 9 and datasheet
+                ' row 1 is the header row.
+                k1 = .Cells(i1, polytomous + 1).End(XlDirection.xlDown).row - i1
+                Area = .Range(.Cells(i1, 1), .Cells(i1 + k1, polytomous + 1 + nrank))
+            End With
+            datasheet = Area.Value()
+        Finally
+            If myBooks IsNot Nothing Then myBooks.Close(False)
+            myExcel.Quit()
+        End Try
         For j1 = 2 To k1 + 1
             ' Blank item-name cells take the name from the row above, so every category row of an
             ' item still matches by name below.
@@ -68,10 +76,6 @@ Partial Public Class TopForm
                 datasheet(j1, 1) = datasheet(j1 - 1, 1)
             End If
         Next j1
-        ' Excel is closed and quit before any check that jumps to ResetCombos, so no exit path
-        ' leaves the instance running. Closing with False discards any changes.
-        myBooks.Close(False)
-        myExcel.Quit()
         myBooks = Nothing
         With ItemSelectionForm.ItemSelectionGridView
             testlength = .RowCount

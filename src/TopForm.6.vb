@@ -52,23 +52,29 @@ Partial Public Class TopForm
 
         ' Start up Excel
         oXls = New Excel.ApplicationClass
-        oXlsBook = oXls.Workbooks.Open(FilePathText.Text)
-        oXls.Visible = False
+        Try
+            oXlsBook = oXls.Workbooks.Open(FilePathText.Text)
+            oXls.Visible = False
 
-        ' Get sheet by name
-        oXlsSheet = oXlsBook.Worksheets(FixCombo_SOM.Text)
+            ' Get sheet by name
+            oXlsSheet = oXlsBook.Worksheets(FixCombo_SOM.Text)
 
-        ' Get data
-        idRow = 2
-        With oXlsSheet
-            ' The end of the contiguous block is found in the last key column (the category column
-            ' when polytomous). Item names may be blank on follow-on rows there. Example: header
-            ' in row 2 and data to row 12 give n = 10.
-            n = .Cells(idRow, polytomous + 1).End(Excel.XlDirection.xlDown).row - idRow
-            ' Value returns a 1-based array. Row 1 is the header and rows 2 to n+1 are data;
-            ' columns are item, optional category, then one per rank.
-            RangeArray = .Range(.Cells(idRow, 1), .Cells(idRow + n, polytomous + 1 + nrank)).Value
-        End With
+            ' Get data
+            idRow = 2
+            With oXlsSheet
+                ' The end of the contiguous block is found in the last key column (the category column
+                ' when polytomous). Item names may be blank on follow-on rows there. Example: header
+                ' in row 2 and data to row 12 give n = 10.
+                n = .Cells(idRow, polytomous + 1).End(Excel.XlDirection.xlDown).row - idRow
+                ' Value returns a 1-based array. Row 1 is the header and rows 2 to n+1 are data;
+                ' columns are item, optional category, then one per rank.
+                RangeArray = .Range(.Cells(idRow, 1), .Cells(idRow + n, polytomous + 1 + nrank)).Value
+            End With
+        Finally
+            ' Terminate Excel, also when opening or reading throws
+            If oXlsBook IsNot Nothing Then oXlsBook.Close(False)
+            oXls.Quit()
+        End Try
         For k = 2 To n + 1
             ' A blank item cell takes the name from the row above, so each category row can be
             ' matched to its item.
@@ -76,9 +82,6 @@ Partial Public Class TopForm
                 RangeArray(k, 1) = RangeArray(k - 1, 1)
             End If
         Next
-        ' Terminate Excel
-        oXlsBook.Close(False)
-        oXls.Quit()
         oXlsBook = Nothing
 
         ' Get itemarray

@@ -35,27 +35,37 @@ Partial Public Class TopForm
                 '外部パラメータシート読込
                 Dim nrange As Integer = Iirtlabel.Length
                 Dim xlApp As New Excel.Application
-                Dim xlBooks As Excel.Workbook
+                Dim xlBooks As Excel.Workbook = Nothing
                 Dim xlSheet As Excel.Worksheet
-                ' This opens a hidden Excel instance. Values are copied into cell_Fix before the
-                ' workbook closes, so nothing below touches Excel.
-                xlBooks = xlApp.Workbooks.Open(FilePathText.Text)
-                xlApp.Visible = False
-                xlSheet = xlBooks.Worksheets(FixCombo_IRT.Text) 'シートオブジェクトのコピーを取得
-
                 Dim row2 As Integer = 2
                 Dim norder As Integer
                 Dim rFix As Excel.Range
-                With xlSheet
-                    ' The extent comes from the key column, which is column 2 for polytomous
-                    ' models, because column 1 may be blank on category rows. End(xlDown) stops
-                    ' above the first blank, so every row read has a category name for the
-                    ' ToString calls below. Sheet row 2 becomes cell_Fix row 1 and is treated as
-                    ' the header; data sits in rows 2 to norder + 1.
-                    norder = CInt(.Cells(row2, polytomous + 1).End(Excel.XlDirection.xlDown).row - row2)
-                    rFix = .Range(.Cells(row2, 1), .Cells(row2 + norder, polytomous + 1 + nrange))
-                End With
-                Dim cell_Fix(,) As Object = CType(rFix.Value, Object(,))
+                Dim cell_Fix(,) As Object
+                ' This opens a hidden Excel instance. Values are copied into cell_Fix before the
+                ' workbook closes, so nothing below touches Excel. Finally closes it and quits,
+                ' also when opening or reading throws.
+                Try
+                    xlBooks = xlApp.Workbooks.Open(FilePathText.Text)
+                    xlApp.Visible = False
+                    xlSheet = xlBooks.Worksheets(FixCombo_IRT.Text) 'シートオブジェクトのコピーを取得
+
+                    With xlSheet
+                        ' The extent comes from the key column, which is column 2 for polytomous
+                        ' models, because column 1 may be blank on category rows. End(xlDown) stops
+                        ' above the first blank, so every row read has a category name for the
+                        ' ToString calls below. Sheet row 2 becomes cell_Fix row 1 and is treated as
+                        ' the header; data sits in rows 2 to norder + 1.
+                        norder = CInt(.Cells(row2, polytomous + 1).End(Excel.XlDirection.xlDown).row - row2)
+                        rFix = .Range(.Cells(row2, 1), .Cells(row2 + norder, polytomous + 1 + nrange))
+                    End With
+                    cell_Fix = CType(rFix.Value, Object(,))
+                Finally
+                    '変更しなかったシートは保存しないこと
+                    If xlBooks IsNot Nothing Then xlBooks.Close(False)
+
+                    'Excel操作完了後
+                    xlApp.Quit()
+                End Try
 
                 ' Range.Value is 1-based. A blank item cell takes the name from the row above, so
                 ' an item name need only appear on its first category row. Empty cells come back
@@ -66,12 +76,6 @@ Partial Public Class TopForm
                         cell_Fix(i, 1) = cell_Fix(i - 1, 1)
                     End If
                 Next
-
-                '変更しなかったシートは保存しないこと
-                xlBooks.Close(False)
-
-                'Excel操作完了後
-                xlApp.Quit()
 
                 'リリース
                 xlBooks = Nothing

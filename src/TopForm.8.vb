@@ -30,22 +30,31 @@ Partial Public Class TopForm
         Dim startRow As Integer
         Dim dataRowNum As Integer
         Dim xlApp1 As Excel.Application = New Excel.Application()
-        Dim objBook As Excel.Workbook
-        objBook = xlApp1.Workbooks.Open(FilePathText.Text)
-        xlApp1.Visible = False
-        'get data sheet
-        Dim objSheet As Excel.Worksheet = objBook.Worksheets(FixCombo_ATS.Text)
-
-        startRow = 2
+        Dim objBook As Excel.Workbook = Nothing
+        Dim objSheet As Excel.Worksheet
         'range object of original data
         Dim range As Excel.Range
-        With objSheet
-            '[Excel] セルの最終行を取得 
-            dataRowNum = .Cells(startRow, polytomous + 1).End(Excel.XlDirection.xlDown).row - startRow
-            range = .Range(.Cells(startRow, 1), .Cells(startRow + dataRowNum, polytomous + 1 + ndim))
-        End With
-        'data values set to an array
-        Dim entireArray(,) As Object = range.Value
+        Dim entireArray(,) As Object
+        Try
+            objBook = xlApp1.Workbooks.Open(FilePathText.Text)
+            xlApp1.Visible = False
+            'get data sheet
+            objSheet = objBook.Worksheets(FixCombo_ATS.Text)
+
+            startRow = 2
+            With objSheet
+                '[Excel] セルの最終行を取得 
+                dataRowNum = .Cells(startRow, polytomous + 1).End(Excel.XlDirection.xlDown).row - startRow
+                range = .Range(.Cells(startRow, 1), .Cells(startRow + dataRowNum, polytomous + 1 + ndim))
+            End With
+            'data values set to an array
+            entireArray = range.Value
+        Finally
+            ' The workbook is closed without saving, so the source file is never changed; it is
+            ' closed and Excel quits also when opening or reading throws.
+            If objBook IsNot Nothing Then objBook.Close(False)
+            xlApp1.Quit()
+        End Try
         Dim r As Integer
         For r = 2 To dataRowNum + 1
             ' A blank label cell inherits the label of the row above, so every coordinate row can
@@ -53,9 +62,6 @@ Partial Public Class TopForm
             ' valid row.
             If CStr(entireArray(r, 1)) = "" Then entireArray(r, 1) = entireArray(r - 1, 1)
         Next
-        ' The workbook is closed without saving, so the source file is never changed.
-        objBook.Close(False)
-        xlApp1.Quit()
 
         objBook = Nothing
 
