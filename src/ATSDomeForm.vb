@@ -254,6 +254,7 @@ Public Class ATSDomeForm
             Next
         Next
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
         'Initialize camera position
         cam(0) = -30 / 180 * Math.PI
@@ -275,6 +276,7 @@ Public Class ATSDomeForm
         ' A new bitmap is made at the current box size on every drawing, so a resized box gets a
         ' full-size image.
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -442,6 +444,7 @@ Public Class ATSDomeForm
     ''' </summary>
     Private Sub UpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadialUpButton.Click
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
         'camera position
         cam(0) = -10 / 180 * Math.PI
@@ -454,6 +457,7 @@ Public Class ATSDomeForm
         ' From here on the image setup is the same as in Draw; keep the two in step.
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -562,6 +566,7 @@ Public Class ATSDomeForm
     ''' </summary>
     Private Sub DownButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadialDownButton.Click
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'camera position
@@ -573,6 +578,7 @@ Public Class ATSDomeForm
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -676,6 +682,7 @@ Public Class ATSDomeForm
     ''' presses.
     ''' </summary>
     Private Sub ToRightButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadialToRightButton.Click
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'camera position
@@ -687,6 +694,7 @@ Public Class ATSDomeForm
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -791,6 +799,7 @@ Public Class ATSDomeForm
     ''' right press.
     ''' </summary>
     Private Sub ToLeftButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadialToLeftButton.Click
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
         'camera position
         cam(1) = 10 / 180 * Math.PI
@@ -801,6 +810,7 @@ Public Class ATSDomeForm
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -907,16 +917,20 @@ Public Class ATSDomeForm
         If LabelColorDialog.ShowDialog() = DialogResult.OK Then
             ' The brush colours the axis titles, and the pen colours the circles, arcs and spokes,
             ' so both must change together.
+            framebrush.Dispose()
             framebrush = New SolidBrush(LabelColorDialog.Color)
+            framepen.Dispose()
             framepen = New Pen(LabelColorDialog.Color, 2)
         End If
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -974,16 +988,20 @@ Public Class ATSDomeForm
         If LabelColorDialog.ShowDialog() = DialogResult.OK Then
             ' The brush fills the item dot, and the pen draws the line from the origin to the
             ' item.
+            coordbrush.Dispose()
             coordbrush = New SolidBrush(LabelColorDialog.Color)
+            coordpen.Dispose()
             coordpen = New Pen(LabelColorDialog.Color, 2)
         End If
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -1039,16 +1057,20 @@ Public Class ATSDomeForm
         If LabelColorDialog.ShowDialog() = DialogResult.OK Then
             ' The brush fills the dome dot, and the pen draws the segment from the item to its
             ' dome point.
+            domebrush.Dispose()
             domebrush = New SolidBrush(LabelColorDialog.Color)
+            domepen.Dispose()
             domepen = New Pen(LabelColorDialog.Color, 2)
         End If
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -1108,12 +1130,14 @@ Public Class ATSDomeForm
                 labeldisplay = 0
         End Select
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -1172,12 +1196,14 @@ Public Class ATSDomeForm
                 labelfs = labelfs + 1
         End Select
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -1235,12 +1261,14 @@ Public Class ATSDomeForm
                 labelfs = labelfs - 1
         End Select
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -1295,15 +1323,18 @@ Public Class ATSDomeForm
     Private Sub LabelColorButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LabelColorButton.Click
         'Label setup
         If LabelColorDialog.ShowDialog() = DialogResult.OK Then
+            labelbrush.Dispose()
             labelbrush = New SolidBrush(LabelColorDialog.Color)
         End If
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic
@@ -1361,12 +1392,14 @@ Public Class ATSDomeForm
             Exit Sub
         End If
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
         Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
         pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(pbox.Image)
         pbox = Nothing 'pbox use end
         With radmap 'Radar map graphic

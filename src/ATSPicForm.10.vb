@@ -11,6 +11,7 @@ Partial Public Class ATSPicForm
         If labelfs > 5 Then
             labelfs -= 1
         End If
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
 
         Dim gMap As Graphics
@@ -27,6 +28,7 @@ Partial Public Class ATSPicForm
         '*** S2007/11/8
         picscale = Math.Min(MapPicBox.Size.Width / wpic, MapPicBox.Size.Height / hpic)
         MapPicBox.Image = New Bitmap(MapPicBox.Size.Width, MapPicBox.Size.Height)
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(MapPicBox.Image)
         gMap = radmap
         gMap.Clear(Color.White)

@@ -35,12 +35,14 @@ Partial Public Class ATSPicForm
                     End Select
             End Select
         End With
+        labelfnt.Dispose()
         labelfnt = New System.Drawing.Font(ffamily, CType(labelfs, Single))
         With MapPicBox
             ' Fits a wpic by hpic picture inside the box while keeping its aspect ratio. A 400 by
             ' 300 box with wpic 200 and hpic 100 gives min(2, 3) = 2.
             picscale = Math.Min(.Size.Width / wpic, .Size.Height / hpic)
             .Image = New Bitmap(.Size.Width, .Size.Height)
+            If radmap IsNot Nothing Then radmap.Dispose()
             radmap = System.Drawing.Graphics.FromImage(.Image)
         End With
         With radmap

@@ -88,6 +88,7 @@ Partial Public Class ATSPicForm
 
         For narrange = fromnum To tonum
 
+            labelfnt.Dispose()
             labelfnt = New System.Drawing.Font(ffamily, labelfs)
 
             With MapPicBox
@@ -95,6 +96,7 @@ Partial Public Class ATSPicForm
                 ' 600x400 box with wpic 300 and hpic 100 gives Min(2, 4) = 2.
                 picscale = Math.Min(.Size.Width / wpic, .Size.Height / hpic)
                 .Image = New Bitmap(.Size.Width, .Size.Height)
+                If radmap IsNot Nothing Then radmap.Dispose()
                 radmap = System.Drawing.Graphics.FromImage(.Image)
             End With
 

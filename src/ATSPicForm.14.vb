@@ -12,6 +12,7 @@ Partial Public Class ATSPicForm
         Dim mapEnabled As Boolean
         mapEnabled = MapCopyButton.Enabled
         If mapEnabled Then
+            labelfnt.Dispose()
             labelfnt = New Font(ffamily, CSng(labelfs))
 
             Dim map As PictureBox
@@ -21,6 +22,7 @@ Partial Public Class ATSPicForm
             ' 100 gives Min(2, 4) = 2.
             picscale = Math.Min(map.Size.Width / wpic, map.Size.Height / hpic)
             map.Image = New Bitmap(map.Size.Width, map.Size.Height)
+            If radmap IsNot Nothing Then radmap.Dispose()
             radmap = Graphics.FromImage(map.Image)
             map = Nothing
             With radmap

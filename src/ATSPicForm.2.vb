@@ -105,7 +105,9 @@ Partial Public Class ATSPicForm
             '地図を描写する PictureBox のサイズを設定し，オブジェクトを生成
             .Image = New Bitmap(.Size.Width, .Size.Height)
             '地図を描写する PictureBox の背景を白にする
-            System.Drawing.Graphics.FromImage(.Image).Clear(Color.White)
+            Using g = System.Drawing.Graphics.FromImage(.Image)
+                g.Clear(Color.White)
+            End Using
         End With
 
         '地図描写パターンを記録
@@ -117,8 +119,11 @@ Partial Public Class ATSPicForm
         ' discarded. Flags belonging to the other map type keep the values they last had.
         dispframe = 1
         dispshade = 1
+        framepen.Dispose()
         framepen = New Pen(Color.ForestGreen, 2)
+        coordbrush.Dispose()
         coordbrush = New SolidBrush(Color.Firebrick)
+        labelbrush.Dispose()
         labelbrush = New SolidBrush(Color.RoyalBlue)
         ' The default object colour is the grey RGB(190, 190, 190).
         trgbR = 190
@@ -132,17 +137,24 @@ Partial Public Class ATSPicForm
                 dispdome = 1
                 dispinray = 1
                 dispoutray = 1
+                coordpen.Dispose()
                 coordpen = New Pen(Color.Firebrick, 2)
+                domepen.Dispose()
                 domepen = New Pen(Color.DarkOrange, 2)
+                framebrush.Dispose()
                 framebrush = New SolidBrush(Color.ForestGreen)
+                domebrush.Dispose()
                 domebrush = New SolidBrush(Color.DarkOrange)
             ' Every index from 1 upward shares the same settings.
             Case Is >= 1
                 disptopo = 1
                 dispedge = 1
                 dispcell = 1
+                voropen.Dispose()
                 voropen = New Pen(Color.RoyalBlue, 2)
+                topobrush.Dispose()
                 topobrush = New SolidBrush(Color.RoyalBlue)
+                vorobrush.Dispose()
                 vorobrush = New SolidBrush(Color.Red)
                 hsbH = 0.0
                 hsbS = 1.0

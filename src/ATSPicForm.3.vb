@@ -126,6 +126,7 @@ Partial Public Class ATSPicForm
             Next
         End With
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
         ' The tilt is -Pi/6 for maptype 0 and 1 and none for maptype 2. lc names the rotated
         ' coordinates, y and z, counted from one.
@@ -137,6 +138,7 @@ Partial Public Class ATSPicForm
         ' Largest scale that fits a wpic by hpic drawing into the box in both directions.
         picscale = Math.Min(MapPicBox.Size.Width / wpic, MapPicBox.Size.Height / hpic)
         MapPicBox.Image = New Bitmap(MapPicBox.Size.Width, MapPicBox.Size.Height)
+        If radmap IsNot Nothing Then radmap.Dispose()
         radmap = Graphics.FromImage(MapPicBox.Image)
         With radmap
             .Clear(Color.White)

@@ -19,6 +19,7 @@ Partial Public Class ATSPicForm
 
                 ' A new label font is built on each click from the current family and size, so
                 ' changed label settings take effect on the next press.
+                labelfnt.Dispose()
                 labelfnt = New Font(ffamily, CSng(labelfs))
 
                 ' The step is -PI/18, which is -10 degrees. The stored coordinate arrays are
@@ -39,6 +40,7 @@ Partial Public Class ATSPicForm
                     ' For example, a 400x300 box with wpic = hpic = 10 gives min(40, 30) = 30.
                     picscale = Math.Min(.Size.Width / wpic, .Size.Height / hpic)
                     .Image = New Bitmap(.Size.Width, .Size.Height)
+                    If radmap IsNot Nothing Then radmap.Dispose()
                     radmap = Graphics.FromImage(.Image)
                 End With
 

@@ -34,6 +34,7 @@ Partial Public Class ATSPicForm
                     ' A fresh bitmap sized to the box is made on every click, so a resized box is
                     ' picked up.
                     .Image = New Bitmap(.Size.Width, .Size.Height)
+                    If radmap IsNot Nothing Then radmap.Dispose()
                     radmap = Graphics.FromImage(.Image)
                 End With
 

@@ -17,6 +17,7 @@ Partial Public Class ATSPicForm
 			Case 2
 			Case Else
 
+				labelfnt.Dispose()
 				labelfnt = New System.Drawing.Font(ffamily, CSng(labelfs))
 
 				' Minus ten degrees in radians, about -0.1745. Each click adds another step,
@@ -39,6 +40,7 @@ Partial Public Class ATSPicForm
 					' A new bitmap replaces the old image on every click, so nothing from the
 					' earlier picture remains.
 					.Image = New Bitmap(.Size.Width, .Size.Height)
+					If radmap IsNot Nothing Then radmap.Dispose()
 					radmap = Graphics.FromImage(.Image)
 				End With
 

@@ -17,6 +17,7 @@ Partial Public Class ATSPicForm
         'Graphics初期化
         If maptype = 2 Then Exit Sub
 
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, CSng(labelfs))
 
         ' Example: cos 10° ≈ 0.9848 and sin 10° ≈ 0.1736. A point with first coordinate 100 and
@@ -34,6 +35,7 @@ Partial Public Class ATSPicForm
             ' wpic = hpic = 200 gives min(3, 2) = 2.
             picscale = Math.Min(.Size.Width / wpic, .Size.Height / hpic)
             .Image = New Bitmap(.Size.Width, .Size.Height)
+            If radmap IsNot Nothing Then radmap.Dispose()
             radmap = Graphics.FromImage(.Image)
         End With
 

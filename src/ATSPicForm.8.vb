@@ -21,27 +21,34 @@ Partial Public Class ATSPicForm
                     Select Case MapColorComboBox.SelectedIndex
                         Case 1 'coord brush
                             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                                coordbrush.Dispose()
                                 coordbrush = New SolidBrush(.Color)
                             End If
                         Case 2 'dome brush
                             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                                domebrush.Dispose()
                                 domebrush = New SolidBrush(.Color)
                             End If
                         Case 3 'coord pen
                             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                                coordpen.Dispose()
                                 coordpen = New Pen(.Color, 2)
                             End If
                         Case 4 'dome pen
                             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                                domepen.Dispose()
                                 domepen = New Pen(.Color, 2)
                             End If
                         Case 5 'label brush
                             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                                labelbrush.Dispose()
                                 labelbrush = New SolidBrush(.Color)
                             End If
                         Case 6 'frame brush, pen
                             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                                framepen.Dispose()
                                 framepen = New Pen(.Color, 2)
+                                framebrush.Dispose()
                                 framebrush = New SolidBrush(.Color)
                             End If
                         Case 7 'shade color
@@ -94,14 +101,17 @@ Partial Public Class ATSPicForm
                     Select Case MapColorComboBox.SelectedIndex
                         Case 1 'node brush
                             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                                topobrush.Dispose()
                                 topobrush = New SolidBrush(.Color)
                             End If
                         Case 2 'edge pen
                             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                                voropen.Dispose()
                                 voropen = New Pen(.Color, 2)
                             End If
                         Case 3 'shade brush
                             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                                cellbrush.Dispose()
                                 cellbrush = New SolidBrush(.Color)
                                 With .Color
                                     hsbH = .GetHue()
@@ -147,10 +157,12 @@ Partial Public Class ATSPicForm
                             End If
                         Case 4 'label brush
                             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                                labelbrush.Dispose()
                                 labelbrush = New SolidBrush(.Color)
                             End If
                         Case 5 'frame pen
                             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                                framepen.Dispose()
                                 framepen = New Pen(.Color, 2)
                             End If
                         Case 6 'rgba0
@@ -192,6 +204,7 @@ Partial Public Class ATSPicForm
         End With
 
         ' The label font is rebuilt on every redraw from ffamily and labelfs.
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
         With MapPicBox
             ' The wpic by hpic drawing is fitted into the box with its aspect ratio kept. For
@@ -200,6 +213,7 @@ Partial Public Class ATSPicForm
             ' A fresh bitmap sized to the box replaces the image each time, so the drawing always
             ' starts from a blank canvas.
             .Image = New Bitmap(.Size.Width, .Size.Height)
+            If radmap IsNot Nothing Then radmap.Dispose()
             radmap = Graphics.FromImage(.Image)
         End With
         With radmap   'Graphicsオブジェクト

@@ -12,12 +12,14 @@ Partial Public Class ATSPicForm
 
         ' The size stops at 20, but the font is rebuilt and the map redrawn on every click.
         If labelfs < 20 Then labelfs += 1
+        labelfnt.Dispose()
         labelfnt = New Font(ffamily, labelfs)
         With MapPicBox
             ' The smaller ratio keeps the wpic by hpic drawing inside the box without distorting
             ' it.
             picscale = Math.Min(.Size.Width / wpic, .Size.Height / hpic)
             .Image = New Bitmap(.Size.Width, .Size.Height)
+            If radmap IsNot Nothing Then radmap.Dispose()
             radmap = Graphics.FromImage(.Image)
         End With
         With radmap
