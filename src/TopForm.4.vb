@@ -257,7 +257,9 @@ Partial Public Class TopForm
                                 ' is blank, it is filled with the remainder. If 1 to n-2 are
                                 ' filled, it is an error. If none are filled, the rank is left
                                 ' blank unless the item has one category; then case 0 matches and
-                                ' the cell becomes 1.
+                                ' the cell becomes 1. Given values already past one leave no room
+                                ' for the blank one, so that rank is checked as a full one.
+                                If trcount2 = datarank(i - 1) - 1 AndAlso trsum > 1 Then trcount2 = datarank(i - 1)
                                 Select Case trcount2
                                     Case datarank(i - 1)
                                         If trsum < 0.999 OrElse trsum > 1.001 Then
@@ -270,16 +272,6 @@ Partial Public Class TopForm
                                             GoTo ResetCombos
                                         End If
                                     Case (datarank(i - 1) - 1)
-                                        ' Given values past one would leave a negative remainder.
-                                        If trsum > 1 Then
-                                            Select Case english
-                                                Case 0
-                                                    MsgBox(fixicrpsumcmt(0) & i & fixicrpsumcmt(1) & .Item(0, datacolumn(i - 1)).Value & fixicrpsumcmt(2) & j & fixicrpsumcmt(3))
-                                                Case 1
-                                                    MsgBox(fixicrpsumcmt(0) & j & fixicrpsumcmt(1) & i & fixicrpsumcmt(2) & .Item(0, datacolumn(i - 1)).Value & fixicrpsumcmt(3))
-                                            End Select
-                                            GoTo ResetCombos
-                                        End If
                                         For k = 1 To datarank(i - 1)
                                             With .Item(j + 1, datacolumn(i - 1) + k - 1)
                                                 If .FormattedValue = "" Then

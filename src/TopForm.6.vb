@@ -275,7 +275,10 @@ Partial Public Class TopForm
                                 ' ngomi counts the filled categories for this rank. If all are
                                 ' filled, they must sum to one. If exactly one is blank, it is
                                 ' filled with the remainder. If one to Column1-2 are filled, that
-                                ' is an error. If none are filled, the rank stays free.
+                                ' is an error. If none are filled, the rank stays free. Given values
+                                ' already past one leave no room for the blank one, so that rank is
+                                ' checked as a full one.
+                                If ngomi = Column1(k0 - 1) - 1 AndAlso sumgomi > 1 Then ngomi = Column1(k0 - 1)
                                 Select Case ngomi
                                     Case Column1(k0 - 1)
                                         Select Case sumgomi
@@ -297,16 +300,6 @@ Partial Public Class TopForm
                                     ' Example: three categories holding 0.2, 0.5 and a blank; the
                                     ' blank becomes 1 - 0.7 = 0.3 and is marked blue as fixed.
                                     Case Column1(k0 - 1) - 1
-                                        ' Given values past one would leave a negative remainder.
-                                        If sumgomi > 1 Then
-                                            Select Case english
-                                                Case 0
-                                                    MsgBox(fixicrpsumcmt(0) & k0 & fixicrpsumcmt(1) & .Item(0, idx(k0 - 1)).Value & fixicrpsumcmt(2) & m & fixicrpsumcmt(3))
-                                                Case 1
-                                                    MsgBox(fixicrpsumcmt(0) & m & fixicrpsumcmt(1) & k0 & fixicrpsumcmt(2) & .Item(0, idx(k0 - 1)).Value & fixicrpsumcmt(3))
-                                            End Select
-                                            GoTo ExamineError
-                                        End If
                                         For kk As Integer = 1 To Column1(k0 - 1)
                                             With .Item(m + 1, idx(k0 - 1) + kk - 1)
                                                 If .FormattedValue = "" Then
