@@ -25,7 +25,7 @@ Partial Class ATSDomeForm
         Me.components = New System.ComponentModel.Container
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ATSDomeForm))
         Me.RadialPicBox = New System.Windows.Forms.PictureBox
-        Me.RadialClearButton = New System.Windows.Forms.Button
+        Me.RadialDrawButton = New System.Windows.Forms.Button
         Me.RadialUpButton = New System.Windows.Forms.Button
         Me.RadialDownButton = New System.Windows.Forms.Button
         Me.RadialToRightButton = New System.Windows.Forms.Button
@@ -64,15 +64,15 @@ Partial Class ATSDomeForm
         Me.RadialPicBox.TabIndex = 0
         Me.RadialPicBox.TabStop = False
         '
-        'RadialClearButton
+        'RadialDrawButton
         '
-        Me.RadialClearButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.RadialClearButton.Font = New System.Drawing.Font("MS UI Gothic", 9.0!)
-        Me.RadialClearButton.Location = New System.Drawing.Point(36, 38)
-        Me.RadialClearButton.Name = "RadialClearButton"
-        Me.RadialClearButton.Size = New System.Drawing.Size(42, 32)
-        Me.RadialClearButton.TabIndex = 1
-        Me.RadialClearButton.UseVisualStyleBackColor = True
+        Me.RadialDrawButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.RadialDrawButton.Font = New System.Drawing.Font("MS UI Gothic", 9.0!)
+        Me.RadialDrawButton.Location = New System.Drawing.Point(36, 38)
+        Me.RadialDrawButton.Name = "RadialDrawButton"
+        Me.RadialDrawButton.Size = New System.Drawing.Size(42, 32)
+        Me.RadialDrawButton.TabIndex = 1
+        Me.RadialDrawButton.UseVisualStyleBackColor = True
         '
         'RadialUpButton
         '
@@ -171,7 +171,7 @@ Partial Class ATSDomeForm
         '
         Me.ControlGroupBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.ControlGroupBox.Controls.Add(Me.RadialUpButton)
-        Me.ControlGroupBox.Controls.Add(Me.RadialClearButton)
+        Me.ControlGroupBox.Controls.Add(Me.RadialDrawButton)
         Me.ControlGroupBox.Controls.Add(Me.RadialDownButton)
         Me.ControlGroupBox.Controls.Add(Me.RadialToRightButton)
         Me.ControlGroupBox.Controls.Add(Me.RadialToLeftButton)
@@ -279,7 +279,7 @@ Partial Class ATSDomeForm
 
     End Sub
     Friend WithEvents RadialPicBox As System.Windows.Forms.PictureBox
-    Friend WithEvents RadialClearButton As System.Windows.Forms.Button
+    Friend WithEvents RadialDrawButton As System.Windows.Forms.Button
     Friend WithEvents RadialUpButton As System.Windows.Forms.Button
     Friend WithEvents RadialDownButton As System.Windows.Forms.Button
     Friend WithEvents RadialToRightButton As System.Windows.Forms.Button

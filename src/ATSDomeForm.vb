@@ -174,7 +174,7 @@ Public Class ATSDomeForm
     Private Sub ATSDomeForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Text = strradial
 
-        RadialClearButton.Text = strdraw
+        RadialDrawButton.Text = strdraw
         MapColorGroupBox.Text = strmap
         MapColorButton1.Text = strradialcolor(0)
         MapColorButton2.Text = strradialcolor(1)
@@ -202,7 +202,7 @@ Public Class ATSDomeForm
     ''' starting tilt of -30 degrees about x, draws everything and enables the view controls. Any
     ''' earlier turns are discarded.
     ''' </summary>
-    Private Sub ClearButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadialClearButton.Click
+    Private Sub DrawButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadialDrawButton.Click
         ' Rows 1 to RowCount-1 are read as items; row 0 is not read.
         nitem = ATScoordForm.ATScoordGridView.RowCount - 1
         ReDim lensq(nitem - 1)

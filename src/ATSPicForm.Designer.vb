@@ -5,7 +5,7 @@ Partial Class ATSPicForm
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ATSPicForm))
         Me.MapPicBox = New System.Windows.Forms.PictureBox()
-        Me.MapClearButton = New System.Windows.Forms.Button()
+        Me.MapDrawButton = New System.Windows.Forms.Button()
         Me.MapUpButton = New System.Windows.Forms.Button()
         Me.MapDownButton = New System.Windows.Forms.Button()
         Me.MapToRightButton = New System.Windows.Forms.Button()
@@ -44,15 +44,15 @@ Partial Class ATSPicForm
         Me.MapPicBox.TabIndex = 0
         Me.MapPicBox.TabStop = False
         '
-        'MapClearButton
+        'MapDrawButton
         '
-        Me.MapClearButton.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left
-        Me.MapClearButton.Font = New System.Drawing.Font("MS UI Gothic", 9.0!)
-        Me.MapClearButton.Location = New System.Drawing.Point(34, 39)
-        Me.MapClearButton.Name = "MapClearButton"
-        Me.MapClearButton.Size = New System.Drawing.Size(55, 30)
-        Me.MapClearButton.TabIndex = 1
-        Me.MapClearButton.UseVisualStyleBackColor = True
+        Me.MapDrawButton.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left
+        Me.MapDrawButton.Font = New System.Drawing.Font("MS UI Gothic", 9.0!)
+        Me.MapDrawButton.Location = New System.Drawing.Point(34, 39)
+        Me.MapDrawButton.Name = "MapDrawButton"
+        Me.MapDrawButton.Size = New System.Drawing.Size(55, 30)
+        Me.MapDrawButton.TabIndex = 1
+        Me.MapDrawButton.UseVisualStyleBackColor = True
         '
         'MapUpButton
         '
@@ -139,7 +139,7 @@ Partial Class ATSPicForm
         '
         Me.ControlGroupBox.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left
         Me.ControlGroupBox.Controls.Add(Me.MapUpButton)
-        Me.ControlGroupBox.Controls.Add(Me.MapClearButton)
+        Me.ControlGroupBox.Controls.Add(Me.MapDrawButton)
         Me.ControlGroupBox.Controls.Add(Me.MapDownButton)
         Me.ControlGroupBox.Controls.Add(Me.MapToRightButton)
         Me.ControlGroupBox.Controls.Add(Me.MapToLeftButton)
@@ -288,7 +288,7 @@ Partial Class ATSPicForm
     End Sub
 
     Friend WithEvents MapPicBox As System.Windows.Forms.PictureBox
-    Friend WithEvents MapClearButton As System.Windows.Forms.Button
+    Friend WithEvents MapDrawButton As System.Windows.Forms.Button
     Friend WithEvents MapUpButton As System.Windows.Forms.Button
     Friend WithEvents MapDownButton As System.Windows.Forms.Button
     Friend WithEvents MapToRightButton As System.Windows.Forms.Button

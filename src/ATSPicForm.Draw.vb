@@ -2,7 +2,7 @@ Imports System.Drawing.Drawing2D
 Partial Public Class ATSPicForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub MapClearButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapClearButton.Click
+    Private Sub MapDrawButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapDrawButton.Click
 
         ' Grid row 0 is not read. Items are rows 1 to RowCount - 1, with the label in column 0 and
         ' coordinates in columns 1 to ndim.

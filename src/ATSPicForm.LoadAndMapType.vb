@@ -23,7 +23,7 @@ Partial Public Class ATSPicForm
         Me.Text = maptypelist(0)
 
         '地図描写ボタンの名前の設定
-        MapClearButton.Text = strdraw
+        MapDrawButton.Text = strdraw
 
         'Property グループボックスの名前の設定
         PropertyGroupBox.Text = strproperty

@@ -8,7 +8,7 @@ Partial Public Class ATSPicForm
     ''' Redraws the map into a new bitmap sized to the picture box. Nothing is drawn unless
     ''' MapCopyButton is enabled, so the drawing arrays are only read after a map has been produced.
     ''' </summary>
-    Private Sub ATSDomeForm_ResizeEnd(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ResizeEnd
+    Private Sub ATSPicForm_ResizeEnd(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ResizeEnd
         Dim mapEnabled As Boolean
         mapEnabled = MapCopyButton.Enabled
         If mapEnabled Then

@@ -4,7 +4,7 @@ Imports Microsoft.Office.Interop.Excel
 Partial Public Class TopForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub TargetCombo_GTM_DropDownClosed1(ByVal sender As Object, ByVal e As System.EventArgs) Handles TargetCombo_GTM.DropDownClosed
+    Private Sub TargetCombo_GTM_DropDownClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles TargetCombo_GTM.DropDownClosed
         If PriorCheckBox_GTM.CheckState = CheckState.Checked And TargetCombo_GTM.SelectedIndex > 1 Then
             MsgBox(priorcmt2)
             TargetCombo_GTM.SelectedIndex = 1

@@ -124,7 +124,7 @@ Public Class AtsTests
                 Dim map = Global.dalratec.My.MyProject.Forms.ATSPicForm
                 Assert.True(map.Visible)
                 map.MapTypeCombo.SelectedIndex = 2
-                Press(map.MapClearButton)
+                Press(map.MapDrawButton)
                 Dim image = CType(map.MapPicBox.Image, Bitmap)
                 Dim colored As Integer = 0
                 For px = 0 To image.Width - 1 Step 4

@@ -23,13 +23,13 @@ Public Class MapTests
                 Dim map = Global.dalratec.My.MyProject.Forms.ATSPicForm
                 map.Show()
                 map.MapTypeCombo.SelectedIndex = 0
-                Press(map.MapClearButton)
+                Press(map.MapDrawButton)
                 Dim drawn = Pixels(map.MapPicBox)
                 Press(map.MapToRightButton)
                 Assert.NotEqual(drawn, Pixels(map.MapPicBox))
 
                 map.MapTypeCombo.SelectedIndex = 2
-                Press(map.MapClearButton)
+                Press(map.MapDrawButton)
                 drawn = Pixels(map.MapPicBox)
                 Press(map.MapToRightButton)
                 Assert.Equal(drawn, Pixels(map.MapPicBox))
@@ -50,14 +50,14 @@ Public Class MapTests
                 End With
                 Dim dome = Global.dalratec.My.MyProject.Forms.ATSDomeForm
                 dome.Show()
-                Press(dome.RadialClearButton)
+                Press(dome.RadialDrawButton)
                 Assert.True(dome.RadialCopyButton.Enabled)
                 dome.Hide()
                 Dim map = Global.dalratec.My.MyProject.Forms.ATSPicForm
                 map.Show()
                 For t = 0 To 2
                     map.MapTypeCombo.SelectedIndex = t
-                    Press(map.MapClearButton)
+                    Press(map.MapDrawButton)
                     Assert.True(map.PropertyGroupBox.Enabled)
                 Next
                 map.Hide()
