@@ -269,16 +269,14 @@ Public Class ATSDomeForm
         cc1 = Math.Cos(cam(1)) 'constants for x rotation
         sc1 = Math.Sin(cam(1)) 'constants for x rotation
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         ' The smaller ratio keeps the map round and inside the box. Example: a box resized to
         ' 564×470 gives min(1.2, 1.0) = 1.0.
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
         ' A new bitmap is made at the current box size on every drawing, so a resized box gets a
         ' full-size image.
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             ' GDI+ prepends each new transform by default. Points are therefore scaled first and
@@ -453,13 +451,11 @@ Public Class ATSDomeForm
         cc0 = Math.Cos(cam(0)) 'constant for z rotation
         sc0 = Math.Sin(cam(0)) 'constant for z rotation            
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
         ' From here on the image setup is the same as in Draw; keep the two in step.
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -575,12 +571,10 @@ Public Class ATSDomeForm
         cc0 = Math.Cos(cam(0)) 'constant for z rotation
         sc0 = Math.Sin(cam(0)) 'constant for z rotation
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -691,12 +685,10 @@ Public Class ATSDomeForm
         cc1 = Math.Cos(cam(1)) 'constant for x rotation
         sc1 = Math.Sin(cam(1)) 'constant for x rotation
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -807,12 +799,10 @@ Public Class ATSDomeForm
         cc1 = Math.Cos(cam(1)) 'constant for x rotation
         sc1 = Math.Sin(cam(1)) 'constant for x rotation
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -927,12 +917,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -998,12 +986,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -1067,12 +1053,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -1134,12 +1118,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -1200,12 +1182,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -1265,12 +1245,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -1331,12 +1309,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box
@@ -1396,12 +1372,10 @@ Public Class ATSDomeForm
         labelfnt = New Font(ffamily, labelfs)
 
         'Setting of picture box
-        Dim pbox As PictureBox = RadialPicBox  'Set string of picture box name
-        picscale = Math.Min(pbox.Size.Width / wpic, pbox.Size.Height / hpic)
-        pbox.Image = New Bitmap(pbox.Size.Width, pbox.Size.Height) 'Definition of image
+        picscale = Math.Min(RadialPicBox.Size.Width / wpic, RadialPicBox.Size.Height / hpic)
+        RadialPicBox.Image = New Bitmap(RadialPicBox.Size.Width, RadialPicBox.Size.Height) 'Definition of image
         If radmap IsNot Nothing Then radmap.Dispose()
-        radmap = Graphics.FromImage(pbox.Image)
-        pbox = Nothing 'pbox use end
+        radmap = Graphics.FromImage(RadialPicBox.Image)
         With radmap 'Radar map graphic
             .Clear(Color.White) 'Clear graphic
             .TranslateTransform(RadialPicBox.Size.Width / 2, RadialPicBox.Size.Height / 2) ' Set drawing origin to the center of the box

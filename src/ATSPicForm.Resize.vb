@@ -9,22 +9,17 @@ Partial Public Class ATSPicForm
     ''' MapCopyButton is enabled, so the drawing arrays are only read after a map has been produced.
     ''' </summary>
     Private Sub ATSPicForm_ResizeEnd(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ResizeEnd
-        Dim mapEnabled As Boolean
-        mapEnabled = MapCopyButton.Enabled
-        If mapEnabled Then
+        If MapCopyButton.Enabled Then
             labelfnt.Dispose()
             labelfnt = New Font(ffamily, CSng(labelfs))
 
-            Dim map As PictureBox
-            map = MapPicBox
             ' Takes the smaller of the two ratios so the whole wpic by hpic picture fits in both
             ' directions and keeps its aspect. For example, a 600x400 box with wpic 300 and hpic
             ' 100 gives Min(2, 4) = 2.
-            picscale = Math.Min(map.Size.Width / wpic, map.Size.Height / hpic)
-            map.Image = New Bitmap(map.Size.Width, map.Size.Height)
+            picscale = Math.Min(MapPicBox.Size.Width / wpic, MapPicBox.Size.Height / hpic)
+            MapPicBox.Image = New Bitmap(MapPicBox.Size.Width, MapPicBox.Size.Height)
             If radmap IsNot Nothing Then radmap.Dispose()
-            radmap = Graphics.FromImage(map.Image)
-            map = Nothing
+            radmap = Graphics.FromImage(MapPicBox.Image)
             With radmap
                 .Clear(Color.White)
                 ' Moves the origin to the centre of the box. Screen y grows downward, so every y
