@@ -437,9 +437,9 @@ leftup:
         Dim part1 As Object(,)
         Dim part11 As Object(,)
         Dim part12 As Object(,)
-        Dim datacmyt(,) As String
-        Dim labelcmyt() As String
-        Dim skipcmyt(,) As Integer
+        Dim answers(,) As String
+        Dim correctanswers() As String
+        Dim observed(,) As Integer
         Dim maxnumber As Integer
 
         With Data11GridView
@@ -531,57 +531,57 @@ leftup:
             .RowCount = 0
             .ColumnCount = 5 + scoring
             .RowCount = testlength
-            ReDim datacmyt(totalnumber - 1, testlength - 1)
-            ReDim labelcmyt(testlength - 1)
-            ReDim skipcmyt(totalnumber - 1, testlength - 1)
+            ReDim answers(totalnumber - 1, testlength - 1)
+            ReDim correctanswers(testlength - 1)
+            ReDim observed(totalnumber - 1, testlength - 1)
             maxnumber = 1
 
             For c = 1 To testlength
 
-                labelcmyt(c - 1) = part12(1, c)
+                correctanswers(c - 1) = part12(1, c)
 
-                For cmyt = 1 To totalnumber
+                For examinee = 1 To totalnumber
 
-                    datacmyt(cmyt - 1, c - 1) = part1(cmyt, c)
+                    answers(examinee - 1, c - 1) = part1(examinee, c)
 
                     ' VB's = treats Nothing as an empty string, so empty cells match the blank
                     ' indicator. With the first combo entry selected, only cells equal to its
                     ' value count as missing.
-                    If datacmyt(cmyt - 1, c - 1) = missindex Then
-                        skipcmyt(cmyt - 1, c - 1) = 0
+                    If answers(examinee - 1, c - 1) = missindex Then
+                        observed(examinee - 1, c - 1) = 0
                     Else
-                        skipcmyt(cmyt - 1, c - 1) = 1
+                        observed(examinee - 1, c - 1) = 1
                     End If
 
                 Next
 
                 Dim v As Integer = 0
-                Dim scmyt(totalnumber - 1) As String
-                For cmyt = 1 To totalnumber
-                    scmyt(cmyt - 1) = datacmyt(cmyt - 1, c - 1)
-                    v = v + skipcmyt(cmyt - 1, c - 1)
+                Dim sortedanswers(totalnumber - 1) As String
+                For examinee = 1 To totalnumber
+                    sortedanswers(examinee - 1) = answers(examinee - 1, c - 1)
+                    v = v + observed(examinee - 1, c - 1)
                 Next
                 ' Sorting makes equal answers adjacent, so each change between neighbours is a new
                 ' category. The order is string order: "10" sorts before "2", so C1..Cx follow
                 ' text order, not numeric order.
-                Array.Sort(scmyt)
+                Array.Sort(sortedanswers)
                 Dim x As Integer = 0
                 ' 4th + 1iterm catefory 1
-                If scmyt(0) <> missindex Then
+                If sortedanswers(0) <> missindex Then
                     x = 1
                     ' Category x goes in column 3 + scoring + x. That is column 4 for C1, or
                     ' column 5 when the answer column "A" sits at index 4.
                     With .Item(3 + scoring + x, c - 1)
-                        Select Case scmyt(0)
+                        Select Case sortedanswers(0)
                             Case "" : .Value = "(blank)"
                             Case "." : .Value = "(dot)"
-                            Case Else : .Value = scmyt(0) : If (Double.TryParse(scmyt(0), Nothing)) Then .Style.ForeColor = Color.Blue
+                            Case Else : .Value = sortedanswers(0) : If (Double.TryParse(sortedanswers(0), Nothing)) Then .Style.ForeColor = Color.Blue
                         End Select
                     End With
                 End If
 
-                For cmyt = 1 To totalnumber - 1
-                    If scmyt(cmyt - 1) <> scmyt(cmyt) AndAlso scmyt(cmyt) <> missindex Then
+                For examinee = 1 To totalnumber - 1
+                    If sortedanswers(examinee - 1) <> sortedanswers(examinee) AndAlso sortedanswers(examinee) <> missindex Then
                         x = x + 1
                         ' maxnumber starts at 1 because the designer already supplies C1. Columns
                         ' only grow, so they end up sized to the item with the most categories.
@@ -600,10 +600,10 @@ leftup:
                             End With
                         End If
                         With .Item(3 + scoring + x, c - 1)
-                            Select Case scmyt(cmyt)
+                            Select Case sortedanswers(examinee)
                                 Case "" : .Value = "(blank)"
                                 Case "." : .Value = "(dot)"
-                                Case Else : .Value = scmyt(cmyt) : If (Double.TryParse(scmyt(cmyt), Nothing)) Then .Style.ForeColor = Color.Blue
+                                Case Else : .Value = sortedanswers(examinee) : If (Double.TryParse(sortedanswers(examinee), Nothing)) Then .Style.ForeColor = Color.Blue
                             End Select
                         End With
                     End If
@@ -623,14 +623,14 @@ leftup:
                 With Me.ItemSelectionGridView
                     Select Case scoring
                         Case 1
-                            .Item(4, c - 1).Value = labelcmyt(c - 1)
+                            .Item(4, c - 1).Value = correctanswers(c - 1)
                         Case Else
                     End Select
                 End With
             Next
         End With
-        ReDim datacmyt(0, 0)
-        ReDim skipcmyt(0, 0)
+        ReDim answers(0, 0)
+        ReDim observed(0, 0)
 
 
         ItemSelectionGridView.Enabled = True
