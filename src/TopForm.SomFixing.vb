@@ -17,7 +17,7 @@ Partial Public Class TopForm
         Dim nitem1 As String
         Dim n As Integer
         Dim itemarray() As String
-        Dim Column1() As Integer
+        Dim datarank() As Integer
         Dim idx() As Integer
         Dim idRow As Integer
         Dim fr As Object
@@ -95,7 +95,7 @@ Partial Public Class TopForm
         End With
         ReDim itemarray(0 To nitem - 1)
         ReDim fixarray(0 To nitem - 1, 0 To maxncat - 1)
-        ReDim Column1(0 To nitem - 1)
+        ReDim datarank(0 To nitem - 1)
         ' idx(j) is the first grid row of item j+1, since row 0 is the header. Example: items with
         ' 3 and 2 categories give idx = 1, 4, 6, and idx(nitem) is the row count.
         ReDim idx(0 To nitem)
@@ -110,8 +110,8 @@ Partial Public Class TopForm
                         Case 0
                             ' For ungraded items, column 3 gives the category count and the labels
                             ' follow C1Column. That count must not exceed maxncat.
-                            Column1(jj - 1) = .Item(3, j - 1).Value
-                            For k = 1 To Column1(jj - 1)
+                            datarank(jj - 1) = .Item(3, j - 1).Value
+                            For k = 1 To datarank(jj - 1)
                                 fixarray(jj - 1, k - 1) = .Item(.Columns("C1Column").Index + k - 1, j - 1).Value
                             Next
                         Case 1
@@ -124,9 +124,9 @@ Partial Public Class TopForm
                                     fixarray(jj - 1, kk - 1) = .Item(k0, j - 1).Value
                                 End If
                             Next
-                            Column1(jj - 1) = kk
+                            datarank(jj - 1) = kk
                     End Select
-                    idx(jj) = idx(jj - 1) + Column1(jj - 1)
+                    idx(jj) = idx(jj - 1) + datarank(jj - 1)
                 End If
             Next
         End With
@@ -226,12 +226,12 @@ Partial Public Class TopForm
                             .Item(0, 0).Value = " " & stritem
                             .Item(1, 0).Value = " " & strcat
                             .Item(0, idx(k0 - 1)).Value = " " & itemarray(k0 - 1)
-                            For kk As Integer = 1 To Column1(k0 - 1)
+                            For kk As Integer = 1 To datarank(k0 - 1)
                                 .Item(1, idx(k0 - 1) + kk - 1).Value = fixarray(k0 - 1, kk - 1)
                             Next
                             For k = 2 To n + 1
                                 If RangeArray(k, 1) = itemarray(k0 - 1) Then
-                                    For kk As Integer = Column1(k0 - 1) To 1 Step -1
+                                    For kk As Integer = datarank(k0 - 1) To 1 Step -1
                                         ' Category labels are compared as strings, so the sheet
                                         ' label must match the grid label text exactly.
                                         If RangeArray(k, 2).ToString = fixarray(k0 - 1, kk - 1) Then
@@ -252,7 +252,7 @@ Partial Public Class TopForm
                             For m = 1 To nrank
                                 sumgomi = 0
                                 ngomi = 0
-                                For kk As Integer = 1 To Column1(k0 - 1)
+                                For kk As Integer = 1 To datarank(k0 - 1)
                                     fr = .Item(m + 1, idx(k0 - 1) + kk - 1).FormattedValue
                                     If fr <> "" Then
                                         If fr < 0 OrElse fr > 1 Then
@@ -274,13 +274,13 @@ Partial Public Class TopForm
                                 Next
                                 ' ngomi counts the filled categories for this rank. If all are
                                 ' filled, they must sum to one. If exactly one is blank, it is
-                                ' filled with the remainder. If one to Column1-2 are filled, that
+                                ' filled with the remainder. If one to datarank-2 are filled, that
                                 ' is an error. If none are filled, the rank stays free. Given values
                                 ' already past one leave no room for the blank one, so that rank is
                                 ' checked as a full one.
-                                If ngomi = Column1(k0 - 1) - 1 AndAlso sumgomi > 1 Then ngomi = Column1(k0 - 1)
+                                If ngomi = datarank(k0 - 1) - 1 AndAlso sumgomi > 1 Then ngomi = datarank(k0 - 1)
                                 Select Case ngomi
-                                    Case Column1(k0 - 1)
+                                    Case datarank(k0 - 1)
                                         Select Case sumgomi
                                             ' The 0.001 tolerance absorbs rounding in values typed
                                             ' or stored in the sheet, so 0.333 + 0.333 + 0.334
@@ -299,8 +299,8 @@ Partial Public Class TopForm
 
                                     ' Example: three categories holding 0.2, 0.5 and a blank; the
                                     ' blank becomes 1 - 0.7 = 0.3 and is marked blue as fixed.
-                                    Case Column1(k0 - 1) - 1
-                                        For kk As Integer = 1 To Column1(k0 - 1)
+                                    Case datarank(k0 - 1) - 1
+                                        For kk As Integer = 1 To datarank(k0 - 1)
                                             With .Item(m + 1, idx(k0 - 1) + kk - 1)
                                                 If .FormattedValue = "" Then
                                                     .Value = 1 - sumgomi
@@ -309,7 +309,7 @@ Partial Public Class TopForm
                                                 End If
                                             End With
                                         Next
-                                    Case 1 To Column1(k0 - 1) - 2
+                                    Case 1 To datarank(k0 - 1) - 2
 
                                         Select Case english
                                             Case 0
