@@ -14,7 +14,7 @@ Partial Public Class TopForm
         Dim m, k0, j As Integer
         Dim RangeArray(,) As Object
         Dim fixarray(,) As String
-        Dim nitem1 As String
+        Dim fixsheet As String
         Dim n As Integer
         Dim itemarray() As String
         Dim datarank() As Integer
@@ -24,13 +24,13 @@ Partial Public Class TopForm
         Dim sumgomi As Double
         Dim ngomi As Integer
 
-        nitem1 = FixCombo_SOM.Text
+        fixsheet = FixCombo_SOM.Text
         ' The top entry of the combo means no fixed profile, so equating is cleared and nothing is
         ' read.
-        If nitem1 = FixIRPComboTop Then
+        If fixsheet = FixIRPComboTop Then
             equating = 0
             Exit Sub
-        ElseIf nitem1 = DataSheetNameCombo.Text Then
+        ElseIf fixsheet = DataSheetNameCombo.Text Then
             ' The sheet holding the response data cannot also serve as the fixed-profile sheet.
             MsgBox(fixformcmt(0))
             FixCombo_SOM.SelectedIndex = 0
