@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports ExcelAutoFormat = Microsoft.Office.Interop.Excel.XlRangeAutoFormat
 Imports VB = Microsoft.VisualBasic
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports System.Math

@@ -11,11 +11,6 @@ Namespace Microsoft.Office.Interop.Excel
         xlToRight = -4161
     End Enum
 
-    ' Named by an import alias of the program; no line uses a value of it.
-    Public Enum XlRangeAutoFormat
-        xlRangeAutoFormatNone = -4142
-    End Enum
-
     Public Class Application
         Public Property Visible As Boolean
         Public ReadOnly Property Workbooks As New Workbooks
