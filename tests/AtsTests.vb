@@ -16,12 +16,6 @@ Public Class AtsTests
         Return x
     End Function
 
-    Private Shared Function Analyze(path As String) As XLWorkbook
-        Press(Main.AnalysisButton_ATS)
-        Assert.Equal("Analysis results added to the Excel workbook.", Messages.Last())
-        Return New XLWorkbook(path)
-    End Function
-
     Private Shared Function Coordinates(wb As XLWorkbook, sheet As String) As Double(,)
         Dim ws = wb.Worksheet(sheet)
         Dim x(nitem - 1, 2) As Double
@@ -43,7 +37,7 @@ Public Class AtsTests
                 Main.ItemSortCheckBox_ATS.Checked = False
                 Main.ColoringCheckBox_ATS.Checked = True
                 Dim first As Double(,)
-                Using wb = Analyze(path)
+                Using wb = Analyze(Main.AnalysisButton_ATS, path)
                     Assert.Equal({"Data", "ATS Test", "ATS Item", "ATS JCRR", "ATS CCRR", "ATS Examinee", "ATS Summary"}, wb.Worksheets.Select(Function(w) w.Name).ToArray())
                     Dim both = Enumerable.Range(0, 200).Count(Function(i) data(i, 0) = 1 AndAlso data(i, 1) = 1)
                     Dim q1 = Enumerable.Range(0, 200).Count(Function(i) data(i, 0) = 1)
@@ -87,7 +81,7 @@ Public Class AtsTests
                 Main.ItemSortCheckBox_ATS.Checked = False
                 Commit(Main.FixCombo_ATS, 2)
                 Press(Fixing.FixIRPSetButton)
-                Using wb = Analyze(path)
+                Using wb = Analyze(Main.AnalysisButton_ATS, path)
                     Dim x = Coordinates(wb, "ATS Item")
                     Assert.Equal({0.1, 0.2, 0.3, -0.5, 0.5, 0.5}, {x(0, 0), x(0, 1), x(0, 2), x(3, 0), x(3, 1), x(3, 2)})
                 End Using

@@ -17,12 +17,6 @@ Public Class CdaTests
         Return x
     End Function
 
-    Private Shared Function Analyze(path As String) As XLWorkbook
-        Press(Main.AnalysisButton_CDA)
-        Assert.Equal("Analysis results added to the Excel workbook.", Messages.Last())
-        Return New XLWorkbook(path)
-    End Function
-
     <Fact>
     Public Sub DichotomousRunMatchesHandComputation()
         Run(Sub()
@@ -33,7 +27,7 @@ Public Class CdaTests
                 Main.BiserialCheckBox_CDA.Checked = True
                 Main.ColoringCheckBox_CDA.Checked = True
                 Main.ItemSortCheckBox_CDA.Checked = False
-                Using wb = Analyze(path)
+                Using wb = Analyze(Main.AnalysisButton_CDA, path)
                     Assert.Equal({"Data", "CDA Test", "CDA Item", "CDA Covariance", "CDA Correlation", "CDA Examinee", "CDA Summary"}, wb.Worksheets.Select(Function(w) w.Name).ToArray())
 
                     ' scores by hand
@@ -94,7 +88,7 @@ Public Class CdaTests
                 Main.ColoringCheckBox_CDA.Checked = False
                 Main.ItemSortCheckBox_CDA.Checked = True
                 Press(Main.AnalysisButton_CDA)
-                Using wb = Analyze(path)
+                Using wb = Analyze(Main.AnalysisButton_CDA, path)
                     Assert.Equal("CDA Test (2)", wb.Worksheet(8).Name)
                     Dim corr = wb.Worksheet("CDA Correlation")
                     Assert.Equal(0, TableRow(corr, "Tetrachoric Correlation Matrix"))
@@ -112,7 +106,7 @@ Public Class CdaTests
                 Next
                 path = NewBook(Sub(wb) AddAnswers(wb, "Data", {"Q1", "Q2", "Q3"}, lowfirst, {"a", "b", "c"}))
                 SelectAll(path, "Data", True)
-                Using wb = Analyze(path)
+                Using wb = Analyze(Main.AnalysisButton_CDA, path)
                     Dim item = wb.Worksheet("CDA Item")
                     Assert.Equal({"Q2", "Q3", "Q1"}, {item.Cell(3, 1).GetString(), item.Cell(4, 1).GetString(), item.Cell(5, 1).GetString()})
                     Assert.Equal("Q2", wb.Worksheet("CDA Covariance").Cell(2, 2).GetString())
@@ -127,7 +121,7 @@ Public Class CdaTests
                 Dim path = NewBook(Sub(wb) AddAnswers(wb, "Data", {"Q1", "Q2"}, data, {"a", "b"}))
                 SelectAll(path, "Data", True)
                 Main.ModelCombo_CDA.SelectedIndex = 1
-                Using wb = Analyze(path)
+                Using wb = Analyze(Main.AnalysisButton_CDA, path)
                     Dim cat = wb.Worksheet("CDA Category")
                     Assert.Equal({"(blank)", "a", "b", "c"}, Enumerable.Range(3, 4).Select(Function(r) cat.Cell(r, 2).GetString()).ToArray())
                     Assert.Equal("Q1", cat.Cell(3, 1).GetString())
@@ -160,7 +154,7 @@ Public Class CdaTests
                 Main.TetraCheckBox_CDA.Checked = True
                 Main.BiserialCheckBox_CDA.Checked = True
                 Main.ItemSortCheckBox_CDA.Checked = False
-                Using wb = Analyze(path)
+                Using wb = Analyze(Main.AnalysisButton_CDA, path)
                     Dim corr = wb.Worksheet("CDA Correlation")
                     Dim t = TableRow(corr, "Polychoric Correlation Matrix")
                     Assert.InRange(corr.Cell(t + 3, 2).GetDouble(), 0.54, 0.66)

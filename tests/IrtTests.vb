@@ -45,12 +45,6 @@ Public Class IrtTests
         Return path
     End Function
 
-    Private Shared Function Analyze(path As String) As XLWorkbook
-        Press(Main.AnalysisButton_IRT)
-        Assert.Equal("Analysis results added to the Excel workbook.", Messages.Last())
-        Return New XLWorkbook(path)
-    End Function
-
     Private Shared Function Correlation(x As Double(), y As Double()) As Double
         Dim mx = x.Average(), my = y.Average()
         Return Enumerable.Range(0, x.Length).Sum(Function(i) (x(i) - mx) * (y(i) - my)) / Math.Sqrt(x.Sum(Function(v) (v - mx) ^ 2) * y.Sum(Function(v) (v - my) ^ 2))
@@ -61,7 +55,7 @@ Public Class IrtTests
         Ui.Run(Sub()
                    Dim theta As Double() = Nothing
                    Dim path = Run(0, 1000, 2, theta)
-                   Using wb = Analyze(path)
+                   Using wb = Analyze(Main.AnalysisButton_IRT, path)
                        Dim item = wb.Worksheet("IRT Item")
                        Assert.Equal("A (Slope)", item.Cell(2, 2).GetString())
                        Assert.Equal("", item.Cell(2, 4).GetString())
@@ -87,7 +81,7 @@ Public Class IrtTests
                    For nparam = 3 To 5
                        Dim theta As Double() = Nothing
                        Dim path = Run(0, 400, nparam, theta)
-                       Using wb = Analyze(path)
+                       Using wb = Analyze(Main.AnalysisButton_IRT, path)
                            Dim item = wb.Worksheet("IRT Item")
                            Assert.Equal(nparam + 1, item.Row(2).CellsUsed().Count())
                            For j = 0 To nitem - 1
@@ -106,7 +100,7 @@ Public Class IrtTests
         Ui.Run(Sub()
                    Dim theta As Double() = Nothing
                    Dim path = Run(2, 1000, 2, theta)
-                   Using wb = Analyze(path)
+                   Using wb = Analyze(Main.AnalysisButton_IRT, path)
                        Dim item = wb.Worksheet("IRT Item")
                        For j = 0 To nitem - 1
                            Assert.InRange(item.Cell(3 + 3 * j, 3).GetDouble() - slopes(j), -0.35, 0.35)
@@ -120,7 +114,7 @@ Public Class IrtTests
                    End Using
 
                    path = Run(1, 1000, 2, theta)
-                   Using wb = Analyze(path)
+                   Using wb = Analyze(Main.AnalysisButton_IRT, path)
                        Dim item = wb.Worksheet("IRT Item")
                        Assert.Equal({"Item", "Category", "A (Slope)", "B (Location)"}, Enumerable.Range(1, 4).Select(Function(c) item.Cell(2, c).GetString()).ToArray())
                        For j = 0 To nitem - 1
@@ -148,7 +142,7 @@ Public Class IrtTests
                    Commit(Main.FixCombo_IRT, 2)
                    Press(Fixing.FixIRPSetButton)
                    Dim first As Double()
-                   Using wb = Analyze(path)
+                   Using wb = Analyze(Main.AnalysisButton_IRT, path)
                        Dim item = wb.Worksheet("IRT Item")
                        Assert.Equal({1.0, 0.5}, {item.Cell(4, 2).GetDouble(), item.Cell(4, 3).GetDouble()})
                        Assert.Equal("", item.Cell(TableRow(item, "Standard Error") + 3, 2).GetString())
@@ -160,7 +154,7 @@ Public Class IrtTests
                    Commit(Main.FixCombo_IRT, Main.FixCombo_IRT.Items.IndexOf("IRT Item"))
                    Assert.Equal(first(6), Fixing.FixIRPGridView.Item(2, 7).Value)
                    Press(Fixing.FixIRPSetButton)
-                   Using wb = Analyze(path)
+                   Using wb = Analyze(Main.AnalysisButton_IRT, path)
                        Assert.Equal(first, Enumerable.Range(3, nitem).Select(Function(r) wb.Worksheet("IRT Item (2)").Cell(r, 3).GetDouble()).ToArray())
                    End Using
                End Sub)

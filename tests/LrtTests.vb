@@ -54,12 +54,6 @@ Public Class LrtTests
         Next
     End Sub
 
-    Private Shared Function Analyze(path As String, tab As Integer) As XLWorkbook
-        Press(If(tab = 0, Main.AnalysisButton_GTM, Main.AnalysisButton_SOM))
-        Assert.Equal("Analysis results added to the Excel workbook.", Messages.Last())
-        Return New XLWorkbook(path)
-    End Function
-
     <Fact>
     Public Sub GtmDichotomousRunRecoversRisingProfilesAndItsFit()
         Run(Sub()
@@ -67,7 +61,7 @@ Public Class LrtTests
                 Setup(0, path, 0, 3)
                 Main.FitCheckBox_GTM.Checked = True
                 Main.GraphCheckBox_GTM.Checked = True
-                Using wb = Analyze(path, 0)
+                Using wb = Analyze(Main.AnalysisButton_GTM, path)
                     Assert.Equal({"Data", "GTM Test", "GTM Item", "GTM Item Graph", "GTM Examinee", "GTM Summary"}, wb.Worksheets.Select(Function(w) w.Name).ToArray())
                     Dim irp = Matrix(wb.Worksheet("GTM Item"), 3, 2, nitem, 3)
                     For j = 0 To nitem - 1
@@ -106,7 +100,7 @@ Public Class LrtTests
                 For Each kind In {1, 2}
                     Dim path = Book(kind)
                     Setup(0, path, kind, 3)
-                    Using wb = Analyze(path, 0)
+                    Using wb = Analyze(Main.AnalysisButton_GTM, path)
                         Dim cat = wb.Worksheet("GTM Category")
                         Dim icrp = Matrix(cat, 3, 3, 3 * nitem, 3)
                         For j = 0 To nitem - 1
@@ -134,7 +128,7 @@ Public Class LrtTests
                 Commit(Main.FixCombo_GTM, 2)
                 Press(Fixing.FixIRPSetButton)
                 Dim irp As Double(,)
-                Using wb = Analyze(path, 0)
+                Using wb = Analyze(Main.AnalysisButton_GTM, path)
                     irp = Matrix(wb.Worksheet("GTM Item"), 3, 2, nitem, 3)
                     Assert.Equal({0.1, 0.5, 0.9}, {irp(1, 0), irp(1, 1), irp(1, 2)})
                     For j = 0 To nitem - 1
@@ -146,7 +140,7 @@ Public Class LrtTests
                 Commit(Main.FixCombo_GTM, Main.FixCombo_GTM.Items.IndexOf("GTM Item"))
                 Assert.Equal(irp(4, 2), Fixing.FixIRPGridView.Item(3, 5).Value)
                 Press(Fixing.FixIRPSetButton)
-                Using wb = Analyze(path, 0)
+                Using wb = Analyze(Main.AnalysisButton_GTM, path)
                     Assert.Equal(irp, Matrix(wb.Worksheet("GTM Item (2)"), 3, 2, nitem, 3))
                 End Using
             End Sub)
@@ -172,7 +166,7 @@ Public Class LrtTests
                 Setup(1, path, 0, 3)
                 Assert.Equal("Uniform distribution", Main.TargetCombo_SOM.Text)
                 Dim first As Double(,)
-                Using wb = Analyze(path, 1)
+                Using wb = Analyze(Main.AnalysisButton_SOM, path)
                     Assert.Equal({"Data", "SOM Test", "SOM Item", "SOM Examinee", "SOM Summary"}, wb.Worksheets.Select(Function(w) w.Name).ToArray())
                     first = Matrix(wb.Worksheet("SOM Item"), 3, 2, nitem, 3)
                     For j = 0 To nitem - 1
@@ -212,7 +206,7 @@ Public Class LrtTests
                 Main.MonoIncCheckBox_SOM.Checked = True
                 Commit(Main.FixCombo_SOM, 2)
                 Press(Fixing.FixIRPSetButton)
-                Using wb = Analyze(path, 1)
+                Using wb = Analyze(Main.AnalysisButton_SOM, path)
                     Dim icrp = Matrix(wb.Worksheet("SOM Category"), 3, 3, 3 * nitem, 3)
                     Assert.Equal({0.6, 0.2, 0.2}, {icrp(6, 0), icrp(7, 0), icrp(8, 0)})
                     Assert.Equal(0.6, icrp(8, 2))

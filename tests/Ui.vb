@@ -91,6 +91,13 @@ Public Module Ui
         Raise(button, "OnClick", EventArgs.Empty)
     End Sub
 
+    ''' <summary>Presses a tab's Analyze button, checks its closing message and opens the workbook it saved.</summary>
+    Public Function Analyze(button As Button, path As String) As XLWorkbook
+        Press(button)
+        Assert.Equal("Analysis results added to the Excel workbook.", Messages.Last())
+        Return New XLWorkbook(path)
+    End Function
+
     Public Sub Commit(combo As ComboBox, index As Integer)
         combo.SelectedIndex = index
         Raise(combo, "OnSelectionChangeCommitted", EventArgs.Empty)
